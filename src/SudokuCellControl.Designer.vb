@@ -1,0 +1,8 @@
+Option Strict On
+
+
+Partial Class SudokuCellControl
+    Inherits System.Windows.Forms.Control
+
+
+End Class
