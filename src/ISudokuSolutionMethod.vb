@@ -21,4 +21,7 @@ Public Interface ISudokuSolutionMethod
     ' Specifies if this method is active in the solution (if it will be called)
     Property Active() As Boolean
 
+    ' Cleared by the solver before each search, so the method initializes again on its next call
+    Property hasBeenExecuted() As Boolean
+
 End Interface

@@ -47,7 +47,7 @@ Public MustInherit Class MethodBaseDoubles
 
 
 
-    Friend Property hasBeenExecuted() As Boolean
+    Friend Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             Return MethodBaseDoubles.myHasBeenExecuted
         End Get

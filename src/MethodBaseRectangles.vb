@@ -99,7 +99,7 @@ Public MustInherit Class MethodBaseRectangles
         iValue1 = xCell.PossibleValues(0)
         iValue2 = xCell.PossibleValues(1)
 
-        myAND = myCol1(iValue1) And myCol1(iValue1) And myCol2(iValue1) And myCol2(iValue1)
+        myAND = myCol1.ValuePositions(iValue1) And myCol1.ValuePositions(iValue1) And myCol2.ValuePositions(iValue1) And myCol2.ValuePositions(iValue1)
 
         ' Reading Item(1) below requires at least two cells for iValue1 in each crossing line.
         If myAND.Count = 2 Then

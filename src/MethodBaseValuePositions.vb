@@ -33,7 +33,7 @@ Partial Public MustInherit Class MethodBaseValuePositions
     ''' <summary>
     ''' MethodColoring reads this flag so that InitValuePositions runs only on its first call.
     ''' </summary>
-    Public Overridable Property hasBeenExecuted() As Boolean
+    Public Overridable Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             Return myHasBeenExecuted
         End Get
@@ -55,6 +55,22 @@ Partial Public MustInherit Class MethodBaseValuePositions
         InitValuePositionsRCB(SudokuBoard.Rows)
         InitValuePositionsRCB(SudokuBoard.Columns)
         InitValuePositionsRCB(SudokuBoard.Blocks)
+    End Sub
+
+    ''' <summary>
+    ''' For each value, the positions (0-8 inside the list) of the cells that still have it as a
+    ''' possible value.
+    ''' </summary>
+    Private Sub InitValuePositionsRCB(ByVal myRCBs As List(Of SudokuCellList))
+        For Each myRCB As SudokuCellList In myRCBs
+            For iValue As Integer = 0 To PV.LegalCharacters.Length - 1
+                Dim myPositions As New PV("")
+                For iPosition As Integer = 0 To myRCB.Count - 1
+                    If myRCB(iPosition).PossibleValues.Contains(iValue) Then myPositions = myPositions.Add(iPosition)
+                Next
+                myRCB.ValuePositions(iValue) = myPositions
+            Next
+        Next
     End Sub
 
     Public MustOverride Function EliminateNext() As SudokuStep Implements ISudokuSolutionMethod.EliminateNext

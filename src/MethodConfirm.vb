@@ -87,7 +87,7 @@ Public Class MethodConfirm
     ''' <summary>
     ''' Kept per instance here, unlike the shared flag in MethodBaseValuePositions.
     ''' </summary>
-    Public Property hasBeenExecuted() As Boolean
+    Public Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             Return myHasBeenExecuted
         End Get

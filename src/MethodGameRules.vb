@@ -36,7 +36,7 @@ Public Class MethodGameRules
         End If
 
         ' New Sudoku Step.  Since this step is performed once for every single cell at the very beginning we will only give it once.
-        tBefore = Timer
+        tBefore = DateAndTime.Timer
         Dim myAction As SudokuAffectedCell
         Dim myCell As SudokuCell
         Dim myPVList As PV
@@ -90,7 +90,7 @@ Public Class MethodGameRules
                 End If ' PV has been cropped
             End If ' cell is empty
         Next ' cell in all cell
-        tAfter = Timer
+        tAfter = DateAndTime.Timer
         ' Timer counts seconds, so the accumulated total is in seconds.
         myExecutionTimes(0) += tAfter - tBefore
 
@@ -232,7 +232,7 @@ Public Class MethodGameRules
         Return s
     End Function
 
-    Private Property hasBeenExecuted() As Boolean
+    Private Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             hasBeenExecuted = myHasBeenExecuted
         End Get

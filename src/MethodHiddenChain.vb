@@ -87,6 +87,19 @@ Partial Public Class MethodHiddenChain
     End Function
 
     ''' <summary>
+    ''' Tries each unit of the list in turn and returns the first step found.
+    ''' </summary>
+    Private Function EliminateRCB(ByVal myRows As List(Of SudokuCellList)) As SudokuStep
+        Dim s As SudokuStep = Nothing
+        For i As Integer = 0 To myRows.Count - 1
+            myRow = myRows(i)
+            s = AddValueToList(New PV(""), 0)
+            If Not s Is Nothing Then Exit For
+        Next
+        Return s
+    End Function
+
+    ''' <summary>
     ''' Builds every set of nChain values in ascending index order starting at myIndex, so each set
     ''' is tried once. With nChain 3 the sets run {1,2,3}, {1,2,4} and so on. Values whose entry has
     ''' a zero count are skipped.
@@ -103,7 +116,7 @@ Partial Public Class MethodHiddenChain
         For i = myIndex To nPOSSIBLEVALUES - 1
 
             ' Add the new value to the list
-            If myRow(i).Count > 0 Then
+            If myRow.ValuePositions(i).Count > 0 Then
                 myTempValue = PV.LegalCharacters(i)
                 myValueList = myValueList.Add(myTempValue)
                 If myValueList.Count = nChain Then

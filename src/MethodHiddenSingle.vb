@@ -102,6 +102,36 @@ Partial Public Class MethodHiddenSingle
     End Function
 
     ''' <summary>
+    ''' Sets the only cell of the unit that can hold the value, and removes the value from its
+    ''' buddies.
+    ''' </summary>
+    Private Function CellFound(ByVal myRow As SudokuCellList, ByVal myCell As SudokuCell, ByVal myValue As Char) As SudokuStep
+        Dim myStep As New SudokuStep
+        Dim myAffectedCell As New SudokuAffectedCell
+
+        amGenerating = Me.SudokuBoard.SudokuBoardControl Is Nothing
+        myStep.LastDifficulty = Difficulty
+        myAffectedCell.Cell = myCell
+        myAffectedCell.PreviousValue = myCell.CellValue
+        myAffectedCell.NewValue = myValue
+        myAffectedCell.PreviousPV = myCell.PossibleValues
+        myAffectedCell.NewPV = New PV(myValue)
+        myStep.AffectedCells.Add(myAffectedCell)
+        If Not amGenerating Then
+            myStep.Heading = Name
+            myStep.Text = "In " & myRow.ToString & " the value " & myValue & " can only go in cell " & myCell.ToString & ".  "
+            For Each myOtherCell As SudokuCell In myRow
+                If Not myOtherCell Is myCell Then myStep.Text &= GetScanningText(myOtherCell, myValue) & "  "
+            Next
+            myStep.Hint = "Look at " & myRow.ToString & ".  Where can the value " & myValue & " go?  "
+        End If
+        myCell.PossibleValues = myAffectedCell.NewPV
+        myCell.CellValue = myValue
+        CheckBuddies(myCell, myStep, myValue)
+        Return myStep
+    End Function
+
+    ''' <summary>
     ''' Builds an explanation of why a cell cannot take cValue. If no buddy holds the value, the
     ''' sentence ends without a reason.
     ''' </summary>

@@ -11,7 +11,7 @@ Public Class MethodIntersection
     ''' This flag is Shared, so a single value covers every instance of this class.
     ''' </summary>
     Private Shared myHasBeenExecuted As Boolean
-    Private Property hasBeenExecuted() As Boolean
+    Private Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             Return myHasBeenExecuted
         End Get

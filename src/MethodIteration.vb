@@ -8,7 +8,7 @@ Public Class MethodIteration
     Private mySudokuBoard As SudokuBoard
 
     Private myHasBeenExecuted As Boolean
-    Private Property hasBeenExecuted() As Boolean
+    Private Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             Return myHasBeenExecuted
         End Get
@@ -28,7 +28,7 @@ Public Class MethodIteration
     ''' only on success.
     ''' </summary>
     Public Function SolveByIteration() As Boolean
-        Dim t1 As Double = Timer
+        Dim t1 As Double = DateAndTime.Timer
         Dim CellValue As String
         Dim Success As Boolean = False
         mySudokuBoard.Clear()
@@ -80,7 +80,7 @@ Solve:
             CopyToCellValueSolved()
         End If
 EndPoint:
-        Dim t2 As Long = Timer
+        Dim t2 As Long = DateAndTime.Timer
         Return Success
     End Function
 

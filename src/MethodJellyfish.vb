@@ -29,9 +29,9 @@ Public Class MethodJellyfish
 
     Public Overrides Function EliminateNext() As SudokuStep
         ' InitValuePositions runs once, on the first call after the executed flag is cleared.
-        If Not get_hasBeenExecuted() Then
+        If Not hasBeenExecuted Then
             InitValuePositions()
-            set_hasBeenExecuted(True)
+            hasBeenExecuted = True
         End If
         Dim mySudokuStep As SudokuStep = Nothing
         If Not Active Then

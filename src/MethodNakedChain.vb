@@ -16,7 +16,7 @@ Public Class MethodNakedChain
     Friend nChain As Integer
 
     Private myHasBeenExecuted As Boolean
-    Private Property hasBeenExecuted() As Boolean
+    Private Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
         Get
             Return myHasBeenExecuted
         End Get

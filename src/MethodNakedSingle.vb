@@ -44,6 +44,36 @@ Partial Public Class MethodNakedSingle
     End Function
 
     ''' <summary>
+    ''' Sets the cell to its only possible value and removes that value from its buddies.
+    ''' </summary>
+    Private Function CellFound(ByVal myCell As SudokuCell) As SudokuStep
+        Dim myStep As New SudokuStep
+        Dim myAffectedCell As New SudokuAffectedCell
+        Dim myValue As String = myCell.PossibleValues.ToString
+
+        amGenerating = mySudokuBoard.SudokuBoardControl Is Nothing
+        myStep.LastDifficulty = Difficulty
+        myAffectedCell.Cell = myCell
+        myAffectedCell.PreviousValue = myCell.CellValue
+        myAffectedCell.NewValue = myValue
+        myAffectedCell.PreviousPV = myCell.PossibleValues
+        myAffectedCell.NewPV = myCell.PossibleValues
+        myStep.AffectedCells.Add(myAffectedCell)
+        If Not amGenerating Then
+            Dim myNotPV As PV = Not myCell.PossibleValues
+            myStep.Heading = Name
+            myStep.Text = "Cell " & myCell.ToString & " can only be set to " & myValue & ".  "
+            For i As Short = 0 To myNotPV.Count - 1
+                myStep.Text &= GetBuddyCellText(myAffectedCell, myNotPV, i) & "  "
+            Next
+            myStep.Hint = "Look at cell " & myCell.ToString & ".  Which values do its buddy cells leave it?  "
+        End If
+        myCell.CellValue = myValue
+        CheckBuddies(myCell, myStep, myValue)
+        Return myStep
+    End Function
+
+    ''' <summary>
     ''' i indexes the characters of myNotPV.ToString, so it must be less than that length. A buddy
     ''' is named only when one holding the value is found.
     ''' </summary>
@@ -139,11 +169,13 @@ Partial Public Class MethodNakedSingle
         Next
     End Sub
 
-    Public Function get_hasBeenExecuted() As Boolean
-
-    End Function
-
-    Public Sub set_hasBeenExecuted(ByVal value As Boolean)
-
-    End Sub
+    Private myHasBeenExecuted As Boolean
+    Public Property hasBeenExecuted() As Boolean Implements ISudokuSolutionMethod.hasBeenExecuted
+        Get
+            Return myHasBeenExecuted
+        End Get
+        Set(ByVal value As Boolean)
+            myHasBeenExecuted = value
+        End Set
+    End Property
 End Class

@@ -124,7 +124,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
             myRowTemp = myRows.Item(nRowCount)
             ' This is the set of positions the value still has in the row; Count is how many there
             ' are.
-            nCountValuePositions = myRowTemp(iValue).Count
+            nCountValuePositions = myRowTemp.ValuePositions(iValue).Count
 
             ' check whether the value position exists in the row AND if it is restricted to the
             ' number of rows we are searching for
@@ -187,7 +187,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
         myValuePosition = New PV("")
         While myRowEnum.MoveNext
             myRow = myRowEnum.Current
-            myValuePosition = CType((myValuePosition Or myRow(iValue)), PV)
+            myValuePosition = CType((myValuePosition Or myRow.ValuePositions(iValue)), PV)
         End While
 
         Return myValuePosition
@@ -212,7 +212,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
         myCellList = New SudokuCellList
         While myRowEnum.MoveNext
             myCellListTemp = myRowEnum.Current
-            myInvolvedCells = myCellListTemp.GetCellsFromValuePositions(myCellListTemp(iValue))  ' position of cValue in myRow 
+            myInvolvedCells = myCellListTemp.GetCellsFromValuePositions(myCellListTemp.ValuePositions(iValue))  ' position of cValue in myRow 
             For Each myCellTemp In myInvolvedCells
                 myCellList.Add(myCellTemp)
             Next
@@ -239,7 +239,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
         myInvolvedColumns = New List(Of SudokuCellList)
         While myRowEnum.MoveNext
             myCellListTemp = myRowEnum.Current()
-            myCellList = myCellListTemp.GetCellsFromValuePositions(myCellListTemp(iValue))  ' position of cValue in myRow 
+            myCellList = myCellListTemp.GetCellsFromValuePositions(myCellListTemp.ValuePositions(iValue))  ' position of cValue in myRow 
             For Each myInvolvedCell In myCellList
                 ' select the cell in the column identified by the row
                 myColumnTemp = myInvolvedCell(type2)

@@ -36,16 +36,16 @@ Module ModuleTest
         Dim myGen As New SudokuGenerator2("Puzzles2", NumberOfPuzzles)
         Dim start_time As Double
         Dim elapsedtime As Double
-        Dim endtime As Double = Timer
+        Dim endtime As Double = DateAndTime.Timer
         Debug.Print("Attempting to generate " & NumberOfPuzzles & " puzzles")
         For i As Integer = 0 To NumberOfPuzzles
-            start_time = Timer
+            start_time = DateAndTime.Timer
 
 
             strFileName = myGen.GenerateAndSave()
             ' Timer counts seconds since midnight, so a run that spans midnight gives a negative
             ' time.
-            elapsedtime = Timer - start_time
+            elapsedtime = DateAndTime.Timer - start_time
             ' A null or empty file name is treated as a normal generation failure; the loop goes
             ' on to the next attempt.
             If String.IsNullOrEmpty(strFileName) Then
@@ -207,46 +207,46 @@ Module ModuleTest
 
         ' Each measurement divides the total by the loop count to give the cost of one call,
         ' printed to nine decimals.
-        myDouble = Timer()
+        myDouble = DateAndTime.Timer()
         For x = 1 To 100000
             pv1 = New PV(PV.NewTypeEnum.All)
         Next x
-        myTime = (Timer - myDouble) / 100000
+        myTime = (DateAndTime.Timer - myDouble) / 100000
         Debug.Print("                Time for PV.New=" & Format(myTime, "#0.000000000"))
 
-        myDouble = Timer
+        myDouble = DateAndTime.Timer
         pv1 = New PV(PV.NewTypeEnum.All)
         For x = 1 To 100000
             lmyBoolean = pv1.Contains("9")
         Next x
-        myTime = (Timer() - myDouble) / 100000
+        myTime = (DateAndTime.Timer() - myDouble) / 100000
         Debug.Print("           Time for PV.Contains=" & Format(myTime, "#0.000000000"))
 
-        myDouble = Timer()
+        myDouble = DateAndTime.Timer()
         pv1 = New PV(PV.NewTypeEnum.All)
         For x = 1 To 100000
             ' This loop times a reference assignment only; no PV is built or copied.
             pv3 = pv1
         Next x
-        myTime = (Timer() - myDouble) / 100000
+        myTime = (DateAndTime.Timer() - myDouble) / 100000
         Debug.Print("                Time for PV.Get=" & Format(myTime, "#0.000000000"))
 
-        myDouble = Timer()
+        myDouble = DateAndTime.Timer()
         pv1 = New PV(PV.NewTypeEnum.All)
         pv2 = New PV(PV.NewTypeEnum.None)
         For x = 1 To 100000
             pv3 = pv2 And pv1
         Next x
-        myTime = (Timer() - myDouble) / 100000
+        myTime = (DateAndTime.Timer() - myDouble) / 100000
         Debug.Print("                Time for PV.And=" & Format(myTime, "#0.000000000"))
 
-        myDouble = Timer()
+        myDouble = DateAndTime.Timer()
         pv1 = New PV(PV.NewTypeEnum.All)
         pv2 = New PV(PV.NewTypeEnum.None)
         For x = 1 To 100000
             cString = pv1.ToString
         Next x
-        myTime = (Timer() - myDouble) / 100000
+        myTime = (DateAndTime.Timer() - myDouble) / 100000
         Debug.Print("           Time for PV.Tostring=" & Format(myTime, "#0.000000000"))
     End Sub
     '*******************************************************************************************************************************************
@@ -416,46 +416,46 @@ Module ModuleTest
 
 
         'Solve()
-        myDouble = Timer
+        myDouble = DateAndTime.Timer
         For x = 1 To 1000
             myDL_Board.Solve(True)
         Next x
-        myTime = (Timer - myDouble) / 1000
+        myTime = (DateAndTime.Timer - myDouble) / 1000
         Debug.Print("         myDL_Board.Solve(True)=" & Format(myTime, "#0.000000000"))
 
         'ClearAll()
-        myDouble = Timer
+        myDouble = DateAndTime.Timer
         For x = 1 To 1000
             myDL_Board.ClearAll()
             DL_Test_SetupBoard(myBoard)
         Next x
-        myTime = (Timer - myDouble) / 1000
+        myTime = (DateAndTime.Timer - myDouble) / 1000
 
         Debug.Print("          myDL_Board.ClearAll()=" & Format(myTime, "#0.000000000"))
 
         'SetValue() & DL_Board.ClearValue()
         myDL_Board.ClearAll()
         DL_Test_SetupBoard(myBoard)
-        myDouble = Timer
+        myDouble = DateAndTime.Timer
         For x = 1 To 1000
             ' Each pass places and then clears the same value, so the time covers one set together
             ' with one clear.
             myDL_Board.SetValue(0, 0, 0)
             myDL_Board.ClearValue(0, 0)
         Next x
-        myTime = (Timer - myDouble) / 1000
+        myTime = (DateAndTime.Timer - myDouble) / 1000
         Debug.Print("   myDL_Board.SetValue(0, 0, 0)=" & Format(myTime, "#0.000000000"))
 
 
         'doevents
         myDL_Board.ClearAll()
         DL_Test_SetupBoard(myBoard)
-        myDouble = Timer
+        myDouble = DateAndTime.Timer
         For x = 1 To 1000
             ' This gives the cost of one message-pump call, printed alongside the solver timings.
             Application.DoEvents()
         Next x
-        myTime = (Timer - myDouble) / 1000
+        myTime = (DateAndTime.Timer - myDouble) / 1000
         Debug.Print("         Application.DoEvents()=" & Format(myTime, "#0.000000000"))
 
     End Sub
@@ -554,7 +554,7 @@ Module ModuleTest
         ' The headers are walked leftwards from h.Left, so this also checks the Left links that
         ' the first loop never followed.
         Do Until myStart Is myEnd
-            myCellNode = myStart.Down()
+            myCellNode = myStart.Down
             count = 0
 
             ' Is and = share one precedence and group left to right, so this reads (myStart Is
@@ -599,7 +599,7 @@ Module ModuleTest
             Loop
 
             'Check the Size
-            If myStart.Size() <> count Then
+            If myStart.Size <> count Then
                 Debug.Print("The Size of Column " & myStart.Name() & "is " & myStart.Size & ". It should be " & count)
                 Return False
             End If

@@ -519,6 +519,51 @@ Partial Public Class SudokuBoardControl
     Private Sub CellMouseUp(ByVal myCell As SudokuCellControl, ByVal e As MouseEventArgs)
     End Sub
 
+    ''' <summary>
+    ''' A plain click selects the cell, and the pencil mark under the pointer where marks show. Shift
+    ''' extends the selection to the block from the first corner, Ctrl adds to it. A header cell
+    ''' selects its row or its column, the corner cell all cells. The cell becomes CurrentCell.
+    ''' </summary>
+    Private Sub ProcessCellSelection(ByVal myCell As SudokuCellControl, ByVal myLocation As Point)
+        Dim isShift As Boolean = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
+        Dim isControl As Boolean = (Control.ModifierKeys And Keys.Control) = Keys.Control
+        Dim myPV As New PV(PV.NewTypeEnum.None)
+        Dim iPV As Short = -1
+        If myCell.Type = SudokuCellControl.CellTypeEnum.NormalCell AndAlso PencilMarkVisible AndAlso myCell.isEmpty Then
+            iPV = myCell.GetPVFromLocation(myLocation)
+            If iPV >= 0 Then myPV = New PV(iPV)
+        End If
+
+        If myCell.Type = SudokuCellControl.CellTypeEnum.HeaderCell Then
+            If Not isControl Then ClearSelection(myCell)
+            For Each myPlayCell As SudokuCellControl In myPlayCellList
+                If (myCell.RowIndex = 0 OrElse myPlayCell.RowIndex = myCell.RowIndex) AndAlso _
+                   (myCell.ColumnIndex = 0 OrElse myPlayCell.ColumnIndex = myCell.ColumnIndex) Then myPlayCell.Selected = True
+            Next
+            myCell.Selected = True
+        ElseIf isShift AndAlso Not myTopLeftCell Is Nothing Then
+            SelectCellBlock(myTopLeftCell, myCell)
+            If iPV >= 0 AndAlso Not myTopLeftPVCell Is Nothing Then PVBlockSelect(myTopLeftPVCell, myTopLeftPV, myCell, myPV)
+        Else
+            If isControl Then
+                myCell.PVSelected = myCell.PVSelected Or myPV
+            Else
+                ClearSelection(myCell)
+                myCell.PVSelected = myPV
+            End If
+            myCell.Selected = True
+            myTopLeftCell = myCell
+            If iPV >= 0 Then
+                myTopLeftPVCell = myCell
+                myTopLeftPV = myPV
+            End If
+        End If
+
+        CurrentCell = myCell
+        RaiseEvent CellSelected(myCell)
+        RaiseEvent SelectedCellsChangedByUser()
+    End Sub
+
     Private Sub PVBlockSelect(ByVal myTopLeftPVCell As SudokuCellControl, ByVal myTopLeftPV As PV, ByVal myBottomRightPVCell As SudokuCellControl, ByVal myBottomRightPV As PV)
         'Select all the possible value some cells
         ' for all cells with top left corner (iRow1, iCol1)

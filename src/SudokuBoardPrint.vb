@@ -170,7 +170,7 @@ Public Class SudokuBoardPrint
                 ' get the thick box border. For row 4, column 7: (4 Mod 3) * 3 + 7 Mod 3 = 3 + 1 =
                 ' 4, which is "middle".
                 myBorderPosition = (iCellRowType Mod 3) * 3 + iCellColumnType Mod 3
-                mySudokuCellControl = Me.SudokuBoardControl.SudokuCellControl(iCellRowType, iCellColumnType)
+                mySudokuCellControl = Me.SudokuBoardControl.Cell(iCellRowType, iCellColumnType)
                 Select Case myBorderPosition
                     Case 0 : myS &= vbNewLine & "<td class=""top-left"">"
                     Case 1 : myS &= vbNewLine & "<td class=""top"">"

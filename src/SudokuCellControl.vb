@@ -255,7 +255,7 @@ Partial Public Class SudokuCellControl
             Return myRowIndex
         End Get
         Set(ByVal myValue As Short)
-            myRowIndex = value
+            myRowIndex = myValue
         End Set
     End Property
     Private myRowIndex As Short
@@ -798,6 +798,19 @@ Partial Public Class SudokuCellControl
         Dim myBorder As Pen = New Pen(System.Drawing.SystemColors.ControlText)
         e.Graphics.FillEllipse(myBrush, myRectangle)
         e.Graphics.DrawEllipse(myBorder, myRectangle)
+    End Sub
+#End Region
+
+#Region " Paint Diamond "
+
+    Private Sub PaintDiamond(ByVal e As System.Windows.Forms.PaintEventArgs)
+        ' The corners touch the middle of each side of the cell, 15 percent in from its edges.
+        Dim myDX As Integer = CInt(Me.Width * 0.15)
+        Dim myDY As Integer = CInt(Me.Height * 0.15)
+        Dim myPoints As Point() = {New Point(Me.Width \ 2, myDY), New Point(Me.Width - myDX, Me.Height \ 2), _
+                                   New Point(Me.Width \ 2, Me.Height - myDY), New Point(myDX, Me.Height \ 2)}
+        e.Graphics.FillPolygon(New SolidBrush(Me.CellDiamondColor), myPoints)
+        e.Graphics.DrawPolygon(New Pen(System.Drawing.SystemColors.ControlText), myPoints)
     End Sub
 #End Region
 

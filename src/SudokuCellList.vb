@@ -31,7 +31,7 @@ Partial Public Class SudokuCellList
     ''' myValuePositions. A character that PV.isLegal rejects makes the getter return Nothing and
     ''' the setter do nothing.
     ''' </summary>
-    Default Public Property [ValuePositions](ByVal myChar As Char) As PV
+    Public Property [ValuePositions](ByVal myChar As Char) As PV
         Get
             Dim myValuePosition As PV = Nothing
             If (PV.isLegal(myChar)) Then
@@ -89,7 +89,7 @@ Partial Public Class SudokuCellList
     ''' <summary>
     ''' No range check here; an index outside myValuePositions throws.
     ''' </summary>
-    Default Public Property [ValuePositions](ByVal myValueIndex As Integer) As PV
+    Public Property [ValuePositions](ByVal myValueIndex As Integer) As PV
         Get
             Dim myValuePosition As PV = myValuePositions(myValueIndex)
             Return myValuePosition
@@ -168,6 +168,17 @@ Partial Public Class SudokuCellList
     End Property
     Public Sub New()
         Me.New(0, SudokuCellListType.Other)
+    End Sub
+
+    ''' <summary>
+    ''' A new list allows every value, and holds one value-position slot for each legal character.
+    ''' </summary>
+    Public Sub New(ByVal myNewIndex As Integer, ByVal myType As SudokuCellListType)
+        myIndex = myNewIndex
+        [Type] = myType
+        TypeString = GetListType(myType) & " "
+        ReDim myValuePositions(PV.LegalCharacters.Length - 1)
+        myPossibleValuesGameRules = New PV(PV.NewTypeEnum.All)
     End Sub
 
     Public Overloads Shared Function GetListType(ByVal myType As SudokuCellListType) As String

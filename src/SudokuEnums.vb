@@ -39,3 +39,26 @@ Public Enum SudokuEditModeEnum
     EditMode
     PlayMode
 End Enum
+
+''' <summary>
+''' The Difficulty each method holds once SudokuSolver has sorted and renumbered them from the
+''' defaults in SudokuGlobals (Confirm 0, Game Rules 1, ... Iteration 18).
+''' </summary>
+Public Enum SolutionMethodEnum
+    NakedSingle_3x3 = 2
+    HiddenSingle_3x3 = 3
+    NakedPair_3x3 = 4
+    HiddenPair_3x3 = 5
+    Intersection = 6
+    XWing = 7
+    XYWing = 8
+    NakedChain = 9
+    XYZWing = 10
+    UniqueRectangle1 = 11
+    UniqueRectangle2 = 12
+    HiddenChain = 13
+    SwordFish = 14
+    JellyFish = 15
+    Coloring = 16
+    ForcingChain = 17
+End Enum

@@ -83,11 +83,11 @@ Public Class SudokuGenerator1
     Public Overridable Sub GenerateLots()
         Dim myFileSaved As String
         Dim timeFrom As Double
-        Dim timeElapsedTotal As Double = Timer
+        Dim timeElapsedTotal As Double = DateAndTime.Timer
         Do While Enabled
-            timeFrom = Timer
+            timeFrom = DateAndTime.Timer
             myFileSaved = GenerateAndSave()
-            Dim timeElapsed As Double = Timer - timeFrom
+            Dim timeElapsed As Double = DateAndTime.Timer - timeFrom
 
             RaiseEvent SudokuBoardSaved(myFileSaved)
             ' Lets the form process events between puzzles; this is the only point at which a
@@ -315,7 +315,7 @@ Public Class SudokuGenerator1
             CreateDirectory(myDirectoryName)
 
             DifficultySaved = myDifficulty
-            Dim milli As Double = Timer
+            Dim milli As Double = DateAndTime.Timer
             ' Keeps the fractional seconds of Timer as milliseconds: 3601.2345 gives 234, written
             ' "234".
             milli = milli - Int(milli)

@@ -275,7 +275,7 @@ Public Class SudokuBoard
                         ' Boolean.
                         isStartingValue = sIsStartingValue
                         If isStartingValue Then
-                            myMode = SudokuEditModeEnum.PlayMode
+                            ReadFile = SudokuEditModeEnum.PlayMode
                         End If
                         ' The value is set before the starting flag, because setting an empty
                         ' value clears isStartingValue. Setting the value also updates the peers'

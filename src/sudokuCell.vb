@@ -42,7 +42,7 @@ Public Class SudokuCell
         End Set
     End Property
 
-    Private myCellValue As String
+    Private myCellValue As String = ""
     Private Shared myLegalCharacters As String = PV.LegalCharacters()
     Private Shared ALPHABET As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
 
