@@ -463,7 +463,7 @@ Public Class DL_Row
             Const myNumvalues As Integer = 9
             ' For example, argI 100 gives iRow = 99 \ 81 = 1 and iVal = 99 Mod 9 = 0.
             iRow = Int((argI - 1) / myNumColumns)
-            iCol = Int((argI - 1) Mod myNumColumns / myNumRows)
+            iCol = Int(((argI - 1) Mod myNumColumns) / myNumRows)
             iVal = (argI - 1) Mod myNumvalues
             iBlock = Int(iRow / 3) * 3 + Int(iCol / 3)
         End If

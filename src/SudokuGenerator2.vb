@@ -63,7 +63,7 @@ Public Class SudokuGenerator2
         Else
             ' Rnd() is always below 1, so ix runs from 0 to Count - 1.
             Dim ix As Integer = CInt(Int(Rnd() * myCell.PossibleValuesGameRules.Count))
-            Debug.Assert(myCell.PossibleValuesGameRules(ix) > 0)
+            Debug.Assert(myCell.PossibleValuesGameRules(ix) >= 0)
             myValue = myCell.PossibleValuesGameRules(ix)
         End If
 

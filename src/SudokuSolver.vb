@@ -139,9 +139,10 @@ Public Class SudokuSolver
             If myStep Is Nothing Then
                 Exit Do
             End If
-            ' Stops at the first step that leaves its single affected cell filled. That step is
-            ' returned before MaxDifficulty and HardestStep are set on it.
-            If myStep.AffectedCells.Count = 1 Then
+            ' Stops at the first step that leaves its first affected cell filled (a fill also
+            ' lists the buddies it took the value from). That step is returned before
+            ' MaxDifficulty and HardestStep are set on it.
+            If myStep.AffectedCells.Count >= 1 Then
                 If myStep.AffectedCells(0).Cell.isFilled Then
                     rtnStep = myStep
                     Return rtnStep
