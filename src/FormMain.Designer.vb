@@ -86,9 +86,6 @@ Partial Class FormMain
         Me.MenuPencilMarks.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MenuShowPencilMarks, Me.MenuNumeric, Me.MenuGraphic, New System.Windows.Forms.ToolStripSeparator(), Me.MenuSetAll, Me.MenuSetOnlyValid, Me.MenuDeleteAll})
         Me.MenuView.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MenuOptions})
         Me.MenuHelp.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MenuRegister, Me.MenuDebugLevel, Me.MenuSelfTest})
-        Me.MenuNextStep.ShortcutKeys = System.Windows.Forms.Keys.F5
-        Me.MenuUndo.ShortcutKeys = System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.Z
-        Me.MenuRedo.ShortcutKeys = System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.Y
         Me.MenuStop.Enabled = False
         Me.MenuShowPencilMarks.CheckOnClick = True
         Me.MenuStripMain.Location = New System.Drawing.Point(0, 0)

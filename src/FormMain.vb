@@ -146,7 +146,20 @@ Public Class FormMain
     End Sub
 
     Private Sub MenuPrintPreview_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuPrintPreview.Click
-        GetBoardPrint().Display()
+        Dim myPrint As SudokuBoardPrint = GetBoardPrint()
+        ShowPage(AddressOf myPrint.Display, myPrint.FileName)
+    End Sub
+
+    ''' <summary>
+    ''' Writes and opens a page. Mono's shell execute finds xdg-open but does not run it, so where
+    ''' the system's opener refuses the page it goes to xdg-open directly.
+    ''' </summary>
+    Private Sub ShowPage(ByVal myShow As Action, ByVal myFile As String)
+        Try
+            myShow()
+        Catch ex As System.ComponentModel.Win32Exception
+            Process.Start("xdg-open", """" & myFile.Replace("\", IO.Path.DirectorySeparatorChar) & """")
+        End Try
     End Sub
 
     Private Sub MenuBooklet_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuBooklet.Click
@@ -158,7 +171,7 @@ Public Class FormMain
         myBooklet.PencilMarksVisible = SudokuBoardControl1.PencilMarkVisible
         myBooklet.PencilMarkMode = SudokuBoardControl1.PencilMarkMode
         myBooklet.ShowDifficulty = True
-        myBooklet.DisplayBooklet(mySudokuSolver.SolutionMethods, CInt(myNumber))
+        ShowPage(Sub() myBooklet.DisplayBooklet(mySudokuSolver.SolutionMethods, CInt(myNumber)), myBooklet.FileName)
     End Sub
 
     Private Sub MenuExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuExit.Click
@@ -233,10 +246,15 @@ Public Class FormMain
         End If
     End Sub
 
+    Private Sub MenuGenerate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuGenerate.Click
+        ' Started once the menu has closed, so that the menus work while it runs.
+        Me.BeginInvoke(New MethodInvoker(AddressOf GeneratePuzzles))
+    End Sub
+
     ''' <summary>
     ''' Runs until Stop; GenerateLots lets the window work between puzzles.
     ''' </summary>
-    Private Sub MenuGenerate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuGenerate.Click
+    Friend Sub GeneratePuzzles()
         If Globals.SymmetricPuzzles Then
             myGenerator = New SudokuGenerator1(Globals.PuzzleSubFolder, Globals.FilesKeep)
         Else

@@ -158,9 +158,9 @@ Public Class SudokuBooklet
                 myStringBuilderPuzzlePairHTML.Append(vbNewLine & "<p class=""caption"">")
                 If ShowDifficulty Then
                     myMaxDifficulty = mySudokuStep.MaxDifficulty
-                    ' MaxDifficulty is 1-based against the 0-based SolutionMethods list, so a
-                    ' MaxDifficulty of 3 names SolutionMethods(2).
-                    myCaption = "Max Difficulty = " & mySudokuSolver.SolutionMethods(myMaxDifficulty - 1).Name & "; "
+                    ' The solver renumbers its methods by their place in SolutionMethods, so a
+                    ' MaxDifficulty of 3 names SolutionMethods(3).
+                    myCaption = "Max Difficulty = " & mySudokuSolver.SolutionMethods(myMaxDifficulty).Name & "; "
                     myStringBuilderPuzzlePairHTML.Append(myCaption)
                 End If
                 myStringBuilderPuzzlePairHTML.Append("Starting Values = " & mySudokuBoard.NumberStartingValues & "</p>")

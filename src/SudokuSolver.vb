@@ -188,10 +188,11 @@ Public Class SudokuSolver
             Dim mySolutionMethod As ISudokuSolutionMethod
             mySolutionMethod = mySolutionMethodsEnum.Current
             If mySolutionMethod.Active Then
-                ' With a user interface, the flag is re-read from the step list on every call, so
-                ' that case needs a step list. The flag is set even when no step results.
+                ' With a user interface and a step list (the booklet's board has a control but no
+                ' list), the flag is re-read from the step list on every call. The flag is set
+                ' even when no step results.
                 If mySolutionMethod.Difficulty = myMethodGameRules.Difficulty Then
-                    If suppressUserInput = False Then
+                    If suppressUserInput = False AndAlso mySudokuStepList IsNot Nothing Then
                         haveGameRulesBeenRun = mySudokuStepList.containsGameRules
                     End If
 
