@@ -101,7 +101,7 @@ Public Class FormMain
     ''' Play mode marks every filled cell as a starting value, Edit mode clears the others; the
     ''' second read puts back the file's own values, starting values and pencil marks.
     ''' </summary>
-    Private Sub OpenPuzzle(ByVal myFile As String)
+    Friend Sub OpenPuzzle(ByVal myFile As String)
         SetMode(mySudokuBoard.ReadFile(myFile))
         mySudokuBoard.ReadFile(myFile)
         myFileName = myFile
@@ -122,16 +122,18 @@ Public Class FormMain
         If myFileName = "" Then
             MenuSaveAs_Click(sender, e)
         Else
-            mySudokuBoard.WriteFile(myFileName)
+            SavePuzzle(myFileName)
         End If
     End Sub
 
     Private Sub MenuSaveAs_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuSaveAs.Click
         SaveFileDialog1.InitialDirectory = Globals.DataFolder
-        If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-            myFileName = SaveFileDialog1.FileName
-            mySudokuBoard.WriteFile(myFileName)
-        End If
+        If SaveFileDialog1.ShowDialog() = DialogResult.OK Then SavePuzzle(SaveFileDialog1.FileName)
+    End Sub
+
+    Friend Sub SavePuzzle(ByVal myFile As String)
+        myFileName = myFile
+        mySudokuBoard.WriteFile(myFile)
     End Sub
 
     Private Function GetBoardPrint() As SudokuBoardPrint
