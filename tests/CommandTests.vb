@@ -89,4 +89,34 @@ Public Class CommandTests
         myForm.MenuNextStep.PerformClick()
         Assert.Equal(myText, IO.File.ReadAllText(myLog))
     End Sub
+
+    ''' <summary>
+    ''' Collects the failed assertions of the code under test.
+    ''' </summary>
+    Private Class AssertionRecorder
+        Inherits TraceListener
+        Public Failures As New List(Of String)
+        Public Overrides Sub Fail(ByVal myMessage As String, ByVal myDetail As String)
+            Failures.Add(myMessage)
+        End Sub
+        Public Overrides Sub Write(ByVal myMessage As String)
+        End Sub
+        Public Overrides Sub WriteLine(ByVal myMessage As String)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub SelfTestRunsEverySectionToItsEnd()
+        Dim myRecorder As New AssertionRecorder
+        EnterSourceFolder()
+        Trace.Listeners.Add(myRecorder)
+        Try
+            ModuleTest.test()
+        Finally
+            Trace.Listeners.Remove(myRecorder)
+        End Try
+        ' The first commit's expected text for its PHP test vector is not the text that vector
+        ' holds, so that one assertion fails; every other section passes.
+        Assert.Equal(New String() {"Failed to decrypt a string that was encrypted in php."}, myRecorder.Failures.ToArray())
+    End Sub
 End Class

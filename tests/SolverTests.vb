@@ -8,6 +8,7 @@ Public Class SolverTests
 
     Public Sub New()
         Globals = SudokuGlobals.Get()
+        EnterSourceFolder()
         myBoard = New SudokuBoard
         Dim myControl As New SudokuBoardControl
         myControl.SudokuBoard = myBoard
@@ -68,5 +69,52 @@ Public Class SolverTests
                 myMethod.Active = True
             Next
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub HiddenSingleExplainsTheOtherCellsOfTheUnit()
+        myBoard.ReadFile(ModuleTest.TestFolder() & "\hidden_single.xml")
+        Dim myStep As SudokuStep
+        Do
+            myStep = mySolver.EliminateNext()
+        Loop Until myStep.Heading = "Hidden Single"
+        Assert.Matches("^In (Row|Column|Block) . the value (.) can only go in cell ..\.  Cell .. can not be set to \2", myStep.Text)
+        Assert.True(myStep.AffectedCells(0).Cell.isFilled)
+    End Sub
+
+    ''' <summary>
+    ''' ModuleTest's Method_Test and Solve_Test checks: on each file the technique finds its step
+    ''' on the candidates as read, and a full solve needs it at its hardest.
+    ''' </summary>
+    <Theory>
+    <InlineData("naked_single.xml", GetType(MethodNakedSingle), SolutionMethodEnum.NakedSingle_3x3)>
+    <InlineData("hidden_single.xml", GetType(MethodHiddenSingle), SolutionMethodEnum.HiddenSingle_3x3)>
+    <InlineData("naked_pair.xml", GetType(MethodNakedPair), SolutionMethodEnum.NakedPair_3x3)>
+    <InlineData("hidden_pair.xml", GetType(MethodHiddenPair), SolutionMethodEnum.HiddenPair_3x3)>
+    <InlineData("intersection.xml", GetType(MethodIntersection), SolutionMethodEnum.Intersection)>
+    <InlineData("xwing.xml", GetType(MethodXWing), SolutionMethodEnum.XWing)>
+    <InlineData("xywing.xml", GetType(MethodXYWing), SolutionMethodEnum.XYWing)>
+    <InlineData("naked_chain.xml", GetType(MethodNakedChain), SolutionMethodEnum.NakedChain)>
+    <InlineData("xyzwing.xml", GetType(MethodXYZWing), SolutionMethodEnum.XYZWing)>
+    <InlineData("rectangle1.xml", GetType(MethodRectangle1), SolutionMethodEnum.UniqueRectangle1)>
+    <InlineData("rectangle2.xml", GetType(MethodRectangle2), SolutionMethodEnum.UniqueRectangle2)>
+    <InlineData("hidden_chain.xml", GetType(MethodHiddenChain), SolutionMethodEnum.HiddenChain)>
+    <InlineData("swordfish.xml", GetType(MethodSwordfish), SolutionMethodEnum.SwordFish)>
+    <InlineData("jellyfish.xml", GetType(MethodJellyfish), SolutionMethodEnum.JellyFish)>
+    <InlineData("coloring.xml", GetType(MethodColoring), SolutionMethodEnum.Coloring)>
+    <InlineData("forcing_chain.xml", GetType(MethodForcingChains), SolutionMethodEnum.ForcingChain)>
+    Public Sub EachTechniqueFindsItsStep(ByVal myFile As String, ByVal myType As Type, ByVal myDifficulty As SolutionMethodEnum)
+        Dim myPath As String = ModuleTest.TestFolder() & "\" & myFile
+        Dim myRead As New SudokuBoard
+        myRead.ReadFile(myPath)
+        Dim myMethod As ISudokuSolutionMethod = Activator.CreateInstance(myType, myRead)
+        myMethod.hasBeenExecuted = False
+        Assert.NotNull(myMethod.EliminateNext())
+
+        myRead = New SudokuBoard
+        myRead.ReadFile(myPath)
+        Dim myStep As SudokuStep = New SudokuSolver(myRead, Nothing).EliminateAll()
+        Assert.NotNull(myStep)
+        Assert.Equal(CInt(myDifficulty), myStep.MaxDifficulty)
     End Sub
 End Class

@@ -42,4 +42,13 @@ Module UI
         myBoard.WriteFile(myFile)
         Return myFile
     End Function
+
+    ''' <summary>
+    ''' The runner starts in the test assembly's folder; the self test looks for its Test folder
+    ''' in the working directory, which the program has as src/.
+    ''' </summary>
+    Public Sub EnterSourceFolder()
+        Dim myFolder As String = IO.Path.GetDirectoryName(New Uri(GetType(UI).Assembly.CodeBase).LocalPath)
+        ChDir(IO.Path.GetFullPath(IO.Path.Combine(myFolder, "..", "..", "..", "..", "src")))
+    End Sub
 End Module
