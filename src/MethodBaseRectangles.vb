@@ -103,16 +103,16 @@ Public MustInherit Class MethodBaseRectangles
 
         ' Reading Item(1) below requires at least two cells for iValue1 in each crossing line.
         If myAND.Count = 2 Then
-            myCells = myCol1.GetCellsFromValuePositions(iValue1)
-            ' Takes the cell holding iValue1 in the crossing line that is not the one from the
-            ' first pair.
+            myCells = myCol1.GetCellsFromValuePositions(myAND)
+            ' Of the cells at the two positions both crossing lines share, takes the one that is
+            ' not from the first pair.
             If myCells.Item(1) Is wCell Then
                 yCell = myCells.Item(0)
             Else
                 yCell = myCells.Item(1)
             End If
 
-            myCells = myCol2.GetCellsFromValuePositions(iValue1)
+            myCells = myCol2.GetCellsFromValuePositions(myAND)
             If myCells.Item(1) Is xCell Then
                 zCell = myCells.Item(0)
             Else

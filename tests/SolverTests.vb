@@ -117,4 +117,19 @@ Public Class SolverTests
         Assert.NotNull(myStep)
         Assert.Equal(CInt(myDifficulty), myStep.MaxDifficulty)
     End Sub
+
+    ''' <summary>
+    ''' A unique rectangle is made of the cells at the two places both crossing lines share; here a
+    ''' third cell of a crossing line also holds the value.
+    ''' </summary>
+    <Fact>
+    Public Sub RectangleRemovesOnlyFromItsOwnCells()
+        Dim myPuzzle As String = "001000680408002000000000902007006209000700000209400100000800007000600408065007000"
+        For i As Integer = 0 To 80
+            If myPuzzle(i) <> "0" Then myBoard.Cells(i).CellValue = myPuzzle(i)
+        Next
+        Assert.Equal(1, New DL_Board(myBoard).Solve(True))
+        Assert.NotNull(mySolver.EliminateAll())
+        Assert.Equal(myBoard.ToStringSolved, myBoard.ToString)
+    End Sub
 End Class
