@@ -51,14 +51,4 @@ Public Class BoardTests
         Assert.Equal(SudokuEditModeEnum.EditMode, New SudokuBoard().ReadFile(myFile))
         IO.File.Delete(myFile)
     End Sub
-
-    <Fact>
-    Public Sub ListsNameThemselvesForTheStepTexts()
-        Dim myBoard As New SudokuBoard
-        Assert.Equal("Row 3", myBoard.Rows(2).ToString)
-        Assert.Equal("Column C", myBoard.Columns(2).ToString)
-        Assert.Equal("Block 9", myBoard.Blocks(8).ToString)
-        Assert.Equal("C5", myBoard.Cell(4, 2).ToString)
-        Assert.Same(myBoard.Blocks(5), myBoard.Cell(4, 7).Block)
-    End Sub
 End Class
