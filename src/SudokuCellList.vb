@@ -2,8 +2,7 @@ Partial Public Class SudokuCellList
     Inherits List(Of SudokuCell)
 
     ''' <summary>
-    ''' Apart from this declaration, nothing in this file assigns myIndex. The Index and ToString
-    ''' properties only read it.
+    ''' Assigned only by the constructor. The Index and ToString properties only read it.
     ''' </summary>
     Private myIndex As Integer
     Private myPossibleValuesGameRules As PV
