@@ -282,30 +282,25 @@ Public Class FormMain
 #End Region
 
 #Region "Solve"
+    ''' <summary>
+    ''' Shows the step found, or tells the user there is none.
+    ''' </summary>
+    Private Function ShowStepOrSay(ByVal myStep As SudokuStep, ByVal myMessage As String) As Boolean
+        If myStep Is Nothing Then MsgBox(myMessage) Else ShowStep(myStep)
+        Return myStep IsNot Nothing
+    End Function
+
     Private Sub MenuNextStep_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuNextStep.Click
-        Dim myStep As SudokuStep = mySudokuSolver.EliminateNext()
-        If myStep Is Nothing Then
-            MsgBox("No further step was found.")
-        Else
-            ShowStep(myStep)
-        End If
+        ShowStepOrSay(mySudokuSolver.EliminateNext(), "No further step was found.")
     End Sub
 
     Private Sub MenuFillOneCell_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuFillOneCell.Click
-        Dim myStep As SudokuStep = mySudokuSolver.FillOneCell()
-        If myStep Is Nothing Then
-            MsgBox("No cell could be filled.")
-        Else
-            ShowStep(myStep)
-        End If
+        ShowStepOrSay(mySudokuSolver.FillOneCell(), "No cell could be filled.")
     End Sub
 
     Private Sub MenuSolveAll_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuSolveAll.Click
         Dim myStep As SudokuStep = mySudokuSolver.EliminateAll()
-        If myStep Is Nothing Then
-            MsgBox("The puzzle could not be solved.")
-        Else
-            ShowStep(myStep)
+        If ShowStepOrSay(myStep, "The puzzle could not be solved.") Then
             TextBoxStep.Text = "Solved.  The hardest technique used: " & mySudokuSolver.SolutionMethodName(myStep.MaxDifficulty) & vbCrLf & vbCrLf & TextBoxStep.Text
         End If
     End Sub
