@@ -34,12 +34,17 @@ Public Class DL_Dancer
         For iSwap = 1 To 2000
             Dim C1 As DL_Column = GetRandomColumn()
             Dim C2 As DL_Column = GetRandomColumn()
+            If C1 Is C2 Then Continue For
+            ' C1 is taken out of the header list and put back to the right of C2, and its old and
+            ' new neighbours are linked to match.
             Dim OldLeft As DL_Column = C1.Left
             Dim OldRight As DL_Column = C1.Right
-            C1.Left = C2.Left
+            OldLeft.Right = OldRight
+            OldRight.Left = OldLeft
+            C1.Left = C2
             C1.Right = C2.Right
-            C2.Left = OldLeft
-            C2.Right = OldRight
+            C2.Right.Left = C1
+            C2.Right = C1
         Next
     End Sub
 
@@ -210,7 +215,7 @@ Public Class DL_Dancer
             i -= 1
             GetRandomColumn = GetRandomColumn.Right
         Loop
-        If Column Is h Then Column = h.Right
+        If GetRandomColumn Is h Then GetRandomColumn = h.Right
     End Function
 
     Sub PrintSolution(ByVal k As Integer)
@@ -430,7 +435,7 @@ Public Class DL_Node
 
     Public Property i() As Integer
         Set(ByVal Value As Integer)
-            Row.iCol = Value
+            Row.i = Value
         End Set
         Get
             Return Row.i

@@ -172,7 +172,7 @@ Public Class MethodXYWing
                 deletePVStep.Text = Me.Name & " found in the highlighted cells shown.  "
                 deletePVStep.Text &= "If cell " & myXYcell.ToString & " is " & myPV1.ToString & " then cell " & myXZcell.ToString & " must equal " & pVString & ".  "
                 deletePVStep.Text &= "Alternatively if cell " & myXYcell.ToString & " is " & myPV2.ToString & " then cell " & myYZcell.ToString & " must also equal " & pVString & ".  "
-                deletePVStep.Text &= "Cell " & myCell.ToString & " is a buddy to both cell " & myXZcell.ToString & " and cell " & myYZcell.ToString & " and therefore cell " & myCell.ToString & " can never be " & pVString & ".  "
+                deletePVStep.Text &= "Cell " & myAffectedCell.Cell.ToString & " is a buddy to both cell " & myXZcell.ToString & " and cell " & myYZcell.ToString & " and therefore cell " & myAffectedCell.Cell.ToString & " can never be " & pVString & ".  "
                 deletePVStep.Text &= WebSnippets.LinkOpenBrowser(Globals.SudokuHelpDirectory, HelpPage, "See Help")
                 deletePVStep.Hint = "Please look at cells " & myXYcell.ToString & " " & myXZcell.ToString & " " & myYZcell.ToString
                 deletePVStep.Hint &= ". What do you notice?  "
@@ -321,6 +321,7 @@ Public Class MethodXYZWing
                                     If Not myXYZcell Is myXZcell Then
                                         If Not myXYZcell Is myYZcell Then
                                             myNewStep = CheckBlock(myXYZcell.Block, myXYZcell)
+                                            If myNewStep IsNot Nothing Then Exit For
                                         End If
                                     End If
                                 End If  ' We have a successful find

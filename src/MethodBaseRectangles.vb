@@ -99,9 +99,9 @@ Public MustInherit Class MethodBaseRectangles
         iValue1 = xCell.PossibleValues(0)
         iValue2 = xCell.PossibleValues(1)
 
-        myAND = myCol1.ValuePositions(iValue1) And myCol1.ValuePositions(iValue1) And myCol2.ValuePositions(iValue1) And myCol2.ValuePositions(iValue1)
+        myAND = myCol1.ValuePositions(iValue1) And myCol1.ValuePositions(iValue2) And myCol2.ValuePositions(iValue1) And myCol2.ValuePositions(iValue2)
 
-        ' Reading Item(1) below requires at least two cells for iValue1 in each crossing line.
+        ' Reading Item(1) below requires at least two cells for both values in each crossing line.
         If myAND.Count = 2 Then
             myCells = myCol1.GetCellsFromValuePositions(myAND)
             ' Of the cells at the two positions both crossing lines share, takes the one that is

@@ -176,7 +176,7 @@ Public Class MethodForcingChains
             Exit Function
 
         End If
-        If iCell >= myDoublePVCells.Count - 1 Then
+        If iCell >= myDoublePVCells.Count Then
             Exit Function
 
         End If

@@ -69,9 +69,6 @@ Public Class MethodGameRules
 
                     ' We found a cell where the PV is longer than it should be
 
-                    ' Save time taken
-                    myExecutionTimes(0) += tAfter - tBefore
-
 
                     ' Create the action
                     myAction = New SudokuAffectedCell

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Finds values in a row, column or block that can only go where it meets a second unit. Those
-''' values are then removed from the other empty cells of the triplet's block.
+''' values are then removed from the other empty cells of that second unit.
 ''' </summary>
 Public Class MethodIntersection
     Implements ISudokuSolutionMethod
@@ -134,8 +134,8 @@ Public Class MethodIntersection
 
         myStep.LastDifficulty = Difficulty
         myStep.InvolvedCells = myTriplet.GetSudokuCellList
-        ' Only empty cells of the triplet's block that lie outside the triplet are changed.
-        For Each myCell As SudokuCell In myTriplet.Block
+        ' Only empty cells of the second unit that lie outside the triplet are changed.
+        For Each myCell As SudokuCell In myTriplet(0)(Type2)
             If myCell.isEmpty AndAlso Not myTriplet.Contains(myCell) Then
                 ' Example: cell {1,5,7} and confined {5,7} give reduced {5,7}, so the cell becomes
                 ' {1}.

@@ -76,8 +76,10 @@ Solve:
         Else
             '  all cells have values - we have a solution
             Success = True
-            ' Every cell is copied, givens included.
+            ' Every cell is copied, givens included. The cells filled here are emptied again, so
+            ' that EliminateNext can reveal them.
             CopyToCellValueSolved()
+            mySudokuBoard.Clear()
         End If
 EndPoint:
         Dim t2 As Long = DateAndTime.Timer

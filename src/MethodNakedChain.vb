@@ -95,8 +95,8 @@ Public Class MethodNakedChain
             '  myIndex = -1 = no empty cell found - swap back
             If myIndex >= 0 Then
                 Dim myCell As SudokuCell = myRow.Item(myIndex)
-                ' An empty cell with fewer than two candidates ends the scan at this depth, and
-                ' later cells are not tried from here.
+                ' An empty cell with fewer than two candidates is passed over, and the scan goes on
+                ' with the next cell.
                 If myCell.PossibleValues.Count >= 2 Then
                     '   ok, this cell has 2 or more PV
                     '   we want to see which PV are covered by this cell
@@ -119,7 +119,8 @@ Public Class MethodNakedChain
                     End If
                 Else
                     AddCell2Chain = Nothing
-                    Exit Do
+                    myIndex = myIndex + 1
+                    Continue Do
                 End If
             Else
                 AddCell2Chain = Nothing

@@ -125,7 +125,7 @@ Public Class MethodRectangle2 : Inherits MethodBaseRectangles
         If zCell.Block Is yCell.Block Then
             myAffectedCells = GetAffectedCells(zCell.Block, cDeletePV)
             DeletePV.AffectedCells.AddRange(myAffectedCells)
-            DeletePV.Text &= " and " & zCell.Block.ToString & ".  "
+            myStr = " and " & zCell.Block.ToString & ".  "
         End If
 
         ' Were there any affected cells?

@@ -38,7 +38,7 @@ Module ModuleTest
         Dim elapsedtime As Double
         Dim endtime As Double = DateAndTime.Timer
         Debug.Print("Attempting to generate " & NumberOfPuzzles & " puzzles")
-        For i As Integer = 0 To NumberOfPuzzles
+        For i As Integer = 0 To NumberOfPuzzles - 1
             start_time = DateAndTime.Timer
 
 

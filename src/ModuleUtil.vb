@@ -355,7 +355,7 @@ Class ModuleUtil
             NthArgF = Right(MyString, iLenString - i + 1 - iLenSep)
         Else
             'return token
-            NthArgF = Mid(MyString, i + iLenSep, j - i - 1)
+            NthArgF = Mid(MyString, i + iLenSep, j - i - iLenSep)
         End If
 
     End Function
@@ -418,7 +418,7 @@ Class ModuleUtil
 
         Next
 
-        If (j Mod 2) = 1 Then
+        If j > 0 Then
             InsideBrackets = True
         Else
             InsideBrackets = False
@@ -489,7 +489,7 @@ Class ModuleUtil
         Do Until MyPosition = 0
             'Locate
             ResidualLen = Len(Replace)
-            MyPosition = InStr(1, Replace, A, vbBinaryCompare)
+            MyPosition = InStr(MyPosition, Replace, A, vbBinaryCompare)
             If MyPosition = 0 Then
                 Exit Function
             End If
@@ -499,6 +499,8 @@ Class ModuleUtil
             Pre = Left(Replace, MyPosition - 1)
             Post = Right(Replace, ResidualLen)
             Replace = Pre + B + Post
+            ' The search goes on after the inserted text, which may itself hold A.
+            MyPosition = MyPosition + Len(B)
         Loop
     End Function
 

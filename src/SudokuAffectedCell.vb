@@ -9,7 +9,7 @@ Public Class SudokuAffectedCell
     Public PreviousValue As String = ""
     Public NewValue As String = ""
 
-    Public Function Tostring() As String
+    Public Overrides Function Tostring() As String
         Dim sToString As String
 
         ' E.g. the cell, then "PV:13=>1", then the value before and after.

@@ -231,7 +231,8 @@ Partial Public Class SudokuBoardControl
 
         ' The cells are child controls painted over this fill, so only the CellMargins-wide gaps
         ' between them show the border colour.
-        e.Graphics.FillRectangle(myBrush, New Rectangle(myUpperLeft, myLowerRight))
+        e.Graphics.FillRectangle(myBrush, Rectangle.FromLTRB(myUpperLeft.X, myUpperLeft.Y, myLowerRight.Width, myLowerRight.Height))
+        myBrush.Dispose()
     End Sub
 
     Private Sub PaintBlockBorders(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -276,6 +277,7 @@ Partial Public Class SudokuBoardControl
         myLocation2.Y -= CellMargins / 2.0
         myLocation2.X += ControlArray(7, 9).Width
         e.Graphics.DrawLine(myLine, myLocation1, myLocation2)
+        myLine.Dispose()
 
     End Sub
 
@@ -813,8 +815,8 @@ Partial Public Class SudokuBoardControl
                 End If
             End If
 
-        ElseIf e.KeyCode = Windows.Forms.Keys.Delete Or e.KeyCode = Windows.Forms.Keys.Back Then
-            'Clear Current Cell.
+        ElseIf (e.KeyCode = Windows.Forms.Keys.Delete Or e.KeyCode = Windows.Forms.Keys.Back) And Not myCurrentCell.isStartingValue Then
+            'Clear Current Cell; a starting value is left to the branch below.
             If myCurrentCell.IROW >= 0 AndAlso myCurrentCell.ICOL >= 0 Then
                 myOldSolutionValue = myCurrentCell.CellValue
                 myCurrentCell.CellValue = ""
@@ -1170,6 +1172,7 @@ Partial Public Class SudokuBoardControl
 
     Public Sub ClearCellValues(ByVal myScope As OperationScopeEnum, ByVal myChangeType As ChangeTypeEnum)
         Dim myPV As PV
+        Dim myValue As String
 
         ' Starting-value cells are never cleared here. With scope Selection only selected cells
         ' are cleared; with All every other play cell is.
@@ -1177,6 +1180,8 @@ Partial Public Class SudokuBoardControl
             If Not mySolutionCell.isStartingValue Then
                 If (mySolutionCell.Selected And myScope = OperationScopeEnum.Selection) OrElse myScope = OperationScopeEnum.All Then
                     mySolutionCell.AutoRefresh = False
+                    ' Taken before the clear, so the event reports the old value.
+                    myValue = mySolutionCell.CellValue
                     mySolutionCell.Clear()
                     mySolutionCell.PVSelected = New PV(PV.NewTypeEnum.None)
                     mySolutionCell.PVRemoved = New PV(PV.NewTypeEnum.None)
@@ -1192,7 +1197,7 @@ Partial Public Class SudokuBoardControl
                     ' Programmatic clears, such as the one in the Mode setter, raise no
                     ' CellChangedByUser.
                     If myChangeType = ChangeTypeEnum.UserChange Then
-                        RaiseEvent CellChangedByUser(mySolutionCell, mySolutionCell.CellValue, "", myPV, mySolutionCell.PV)
+                        RaiseEvent CellChangedByUser(mySolutionCell, myValue, "", myPV, mySolutionCell.PV)
                     End If
                 End If
             End If

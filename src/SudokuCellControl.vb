@@ -604,8 +604,10 @@ Partial Public Class SudokuCellControl
             Return myPVBlockSize
         End Get
         Set(ByVal myValue As Size)
-            If myPVBlockSize <> myValue Then Refresh()
+            ' Stored before the repaint, so the repaint uses the new size.
+            Dim isChanged As Boolean = myPVBlockSize <> myValue
             myPVBlockSize = myValue
+            If isChanged Then Refresh()
         End Set
     End Property
     Private myPVBlockSize As Size
@@ -669,12 +671,12 @@ Partial Public Class SudokuCellControl
         Dim myRecommendedPVAndPVPadding As Size
 
         ' Example: a 40 px wide cell with Padding 2 and PVPadding 1 gets 10 px blocks, and this
-        ' returns 30 + 8 + 4 = 42.
+        ' returns 30 + 6 + 4 = 40.
         myRecommendedPVAndPVPadding.Width = (myNewPVBlockSize.Width * 3) _
-                                  + ((PVPadding.Left + PVPadding.Right) * 4) _
+                                  + ((PVPadding.Left + PVPadding.Right) * 3) _
                                   + MyBase.Padding.Left + MyBase.Padding.Right
         myRecommendedPVAndPVPadding.Height = (myNewPVBlockSize.Height * 3) _
-                                  + ((PVPadding.Top + PVPadding.Bottom) * 4) _
+                                  + ((PVPadding.Top + PVPadding.Bottom) * 3) _
                                   + MyBase.Padding.Top + MyBase.Padding.Bottom
 
         Return myRecommendedPVAndPVPadding
@@ -779,6 +781,7 @@ Partial Public Class SudokuCellControl
         Dim myBrush As SolidBrush
         myBrush = New SolidBrush(Me.BackColor)
         e.Graphics.FillRectangle(myBrush, Me.ClientRectangle)
+        myBrush.Dispose()
     End Sub
 
 #End Region
@@ -798,6 +801,8 @@ Partial Public Class SudokuCellControl
         Dim myBorder As Pen = New Pen(System.Drawing.SystemColors.ControlText)
         e.Graphics.FillEllipse(myBrush, myRectangle)
         e.Graphics.DrawEllipse(myBorder, myRectangle)
+        myBrush.Dispose()
+        myBorder.Dispose()
     End Sub
 #End Region
 
@@ -829,6 +834,7 @@ Partial Public Class SudokuCellControl
                              myBrush,
                              Me.ClientRectangle,
                              myStringFormat)
+        myBrush.Dispose()
     End Sub
 
     Private myStringFormat As StringFormat
@@ -865,6 +871,7 @@ Partial Public Class SudokuCellControl
         myRectangle.Height = myRectangle.Height - 2 * myBorderwidth
 
         e.Graphics.DrawRectangle(myBorderPen, myRectangle)
+        myBorderPen.Dispose()
 
     End Sub
 

@@ -122,7 +122,7 @@ Partial Public Class SudokuCellList
     End Property
     Public Property Intersections(ByVal Type1 As SudokuCellListType) As SudokuTripletList
         Get
-            Select Case Type
+            Select Case Type1
                 Case SudokuCellListType.Row
                     Return myXRows
                 Case SudokuCellListType.Column
@@ -130,12 +130,12 @@ Partial Public Class SudokuCellList
                 Case SudokuCellListType.Block
                     Return myXBlocks
             End Select
-            ' Reached when Type is Other, so the getter gives Nothing and the setter stores
+            ' Reached when Type1 is Other, so the getter gives Nothing and the setter stores
             ' nothing.
             Return Nothing
         End Get
         Set(ByVal Value As SudokuTripletList)
-            Select Case Type
+            Select Case Type1
                 Case SudokuCellListType.Row
                     myXRows = Value
                 Case SudokuCellListType.Column

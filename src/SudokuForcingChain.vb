@@ -158,8 +158,9 @@ Public Class SudokuForcingChain
     Public Function FindCommonChain(ByVal myOtherChain As SudokuForcingChain) As SudokuForcingChain
         ' Find the chain holding this cell in the list of Active/Inactive chains
         Dim myCommonChain As SudokuForcingChain = Nothing
-        Dim myStartingChain As SudokuForcingChain = StartingChain
-        ' Returns this tree's root when the other chain's tree contains the root's cell.
+        Dim myStartingChain As SudokuForcingChain = Me
+        ' Returns this node when the other chain's tree contains its cell, else the first such
+        ' node below it.
         Dim myteststartch As SudokuForcingChain = myOtherChain.Find(myStartingChain.Cell)
 
         If myteststartch Is Nothing = False Then
@@ -168,8 +169,8 @@ Public Class SudokuForcingChain
         End If
 
         For Each mysubchain As SudokuForcingChain In myStartingChain.SubBranches
-            myteststartch = mysubchain.FindCommonChain(myOtherChain)
-            If myteststartch Is Nothing = False Then
+            myCommonChain = mysubchain.FindCommonChain(myOtherChain)
+            If myCommonChain Is Nothing = False Then
                 Exit For
             End If
         Next

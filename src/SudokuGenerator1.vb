@@ -28,7 +28,7 @@ Public Class SudokuGenerator1
     Private mySudokuStep As SudokuStep
     Private myDifficultySaved As Integer
 
-    Private Event SudokuBoardSaved(ByVal myFileName As String)
+    Public Event SudokuBoardSaved(ByVal myFileName As String)
 
     Public Sub New(ByVal argPuzzleShortDirectoryName As String, ByVal argFilesKeep As Integer)
         ' Seeds Rnd from the system timer so each run draws different cells and values.
@@ -109,6 +109,8 @@ Public Class SudokuGenerator1
             myGeneratedBoard.Clear()
             timer.PrintTimer("Clear", 30)
             timer.Reset()
+            ' A puzzle that is not saved returns "", not the name of the last file saved.
+            FileSaved = ""
             If (mySudokuStep Is Nothing) = False Then
                 ' Saving comes after Clear, so the file holds the board as Clear leaves it.
                 SaveSudokuBoardIfKeeper(mySudokuStep.MaxDifficulty)
@@ -370,9 +372,10 @@ Public Class SudokuGenerator1
     End Function
     Public Function LowestDiffcultyThatRequiresMoreFiles() As Integer
         Dim i As Integer
-        ' Compares against Globals.FilesKeep. If every slot is full, the loop ends with i one past
-        ' the upper bound, so six slots (0 to 5) return 6.
-        For i = 0 To UBound(myNumPuzzlesSaved)
+        ' Compares against Globals.FilesKeep. Difficulties start at 1, so slot 0 is passed over. If
+        ' every slot is full, the loop ends with i one past the upper bound, so six slots (0 to 5)
+        ' return 6.
+        For i = 1 To UBound(myNumPuzzlesSaved)
             If (myNumPuzzlesSaved(i) < Globals.FilesKeep) Then
                 Return i
             End If

@@ -281,6 +281,7 @@ Class SudokuGlobals
             config = New XmlTextReader(sConfigFile)
             ' Stops the reader from fetching external DTDs or entities that the file references.
             config.XmlResolver = Nothing
+            Try
             While config.Read()
                 If config.NodeType = XmlNodeType.Element Then
                     ' Names are matched against the Case strings as written. For example, the
@@ -407,8 +408,11 @@ Class SudokuGlobals
                     End Select
                 End If
             End While
-            ' Reached only when every element converted without an exception.
-            config.Close()
+            Finally
+                ' Closed also when an element does not convert; the exception still leaves the
+                ' constructor.
+                config.Close()
+            End Try
         End If
     End Sub
 

@@ -206,15 +206,6 @@ Public Class SudokuSolver2
 
             If myStep Is Nothing Then Exit Do
 
-            ' A step counts as a fill only when it touches exactly one cell and that cell is
-            ' filled afterwards. Steps that only remove pencil marks are already applied and
-            ' recorded, and the loop goes on.
-            If myStep.AffectedCells.Count = 1 AndAlso myStep.AffectedCells(0).Cell.isFilled Then
-                ' found it !!
-                myItem = myStep
-                GoTo Exit_Function
-            End If
-
             ' HardestStep is the list Count right after the step was added, which is its one-based
             ' position. Example: a step stored at index 4 gives 5. It stays 0 without a step list.
             If myStep.LastDifficulty > myHighestMaxDifficulty Then
@@ -227,12 +218,19 @@ Public Class SudokuSolver2
             myStep.MaxDifficulty = myHighestMaxDifficulty
             myStep.HardestStep = myHardestStep
             myItem = myStep
+
+            ' A step counts as a fill only when it touches exactly one cell and that cell is
+            ' filled afterwards. Steps that only remove pencil marks are already applied and
+            ' recorded, and the loop goes on.
+            If myStep.AffectedCells.Count = 1 AndAlso myStep.AffectedCells(0).Cell.isFilled Then
+                ' found it !!
+                GoTo Exit_Function
+            End If
         Loop
 
-        ' No single fill was found; if the board is nevertheless full, EliminateAll runs a fresh
-        ' pass starting again with GameRules.
+        ' No single fill was found; if the board is nevertheless full, its last step is returned.
         If Me.SudokuBoard.NumberFilledValues = Me.SudokuBoard.Cells.Count Then
-            Return EliminateAll()
+            Return myItem
         End If
 
         Return Nothing

@@ -139,15 +139,6 @@ Public Class SudokuSolver
             If myStep Is Nothing Then
                 Exit Do
             End If
-            ' Stops at the first step that leaves its first affected cell filled (a fill also
-            ' lists the buddies it took the value from). That step is returned before
-            ' MaxDifficulty and HardestStep are set on it.
-            If myStep.AffectedCells.Count >= 1 Then
-                If myStep.AffectedCells(0).Cell.isFilled Then
-                    rtnStep = myStep
-                    Return rtnStep
-                End If
-            End If
             If myStep.LastDifficulty > maxDiff Then
                 maxDiff = myStep.LastDifficulty
                 If mySudokuStepList IsNot Nothing Then
@@ -160,12 +151,18 @@ Public Class SudokuSolver
             myStep.MaxDifficulty = maxDiff
             myStep.HardestStep = maxStepIndex
             rtnStep = myStep
+            ' Stops at the first step that leaves its first affected cell filled (a fill also
+            ' lists the buddies it took the value from).
+            If myStep.AffectedCells.Count >= 1 Then
+                If myStep.AffectedCells(0).Cell.isFilled Then
+                    Return rtnStep
+                End If
+            End If
         Loop
 
-        ' Runs only when no step filled a cell. If the board is full, EliminateAll is rerun so
-        ' that its last step is returned.
+        ' Runs only when no step filled a cell. If the board is full, the last step is returned.
         If SudokuBoard.NumberFilledValues = SudokuBoard.Cells.Count Then
-            Return EliminateAll()
+            Return rtnStep
         End If
         Return Nothing
     End Function

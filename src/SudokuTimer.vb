@@ -42,7 +42,8 @@ Public Class SudokuTimer
     End Sub
 
     Public Sub StartTimer()
-        ' restart the timer with the current time
+        ' restart the timer from the time it stopped at, so the stopped interval is not counted
+        tStart = DateAndTime.Timer - tEnd
         isTimerRunning = True
     End Sub
 
@@ -73,8 +74,8 @@ Public Class SudokuTimer
 
     Public Function GetTimerString(ByVal myTimerString As String, Optional ByVal myTabPosition As Integer = 30)
         Dim t As Double
-        ' Ignores isTimerRunning and tEnd, and always measures from tStart.
-        t = DateAndTime.Timer - tStart
+        ' A stopped timer reports the time at which it stopped.
+        t = Time
         ' Right-aligns the label to myTabPosition: "Solve" with 30 gets 25 spaces. A label longer
         ' than the tab position makes Space throw ArgumentException.
         Return (Space(myTabPosition - myTimerString.Length) & myTimerString & "; Time=" & Format(t, "#0.000000000"))

@@ -51,4 +51,13 @@ Public Class BoardTests
         Assert.Equal(SudokuEditModeEnum.EditMode, New SudokuBoard().ReadFile(myFile))
         IO.File.Delete(myFile)
     End Sub
+
+    ''' <summary>
+    ''' The text helpers go on after what they put in, even where it holds what they look for.
+    ''' </summary>
+    <Fact>
+    Public Sub ReplaceAndRemoveEndWhenTheNewTextHoldsTheOld()
+        Assert.Equal("a  b", ModuleUtil.Replace("a b", " ", "  "))
+        Assert.Equal("a b c", ModuleUtil.Remove("a,b c", ", "))
+    End Sub
 End Class

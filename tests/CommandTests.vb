@@ -91,6 +91,22 @@ Public Class CommandTests
     End Sub
 
     ''' <summary>
+    ''' The self test's timings: a stopped timer keeps its time, and started again it leaves out
+    ''' the pause.
+    ''' </summary>
+    <Fact>
+    Public Sub StoppedTimerKeepsItsTimeAndLeavesOutThePause()
+        Dim myTimer As New SudokuTimer
+        Threading.Thread.Sleep(100)
+        myTimer.StopTimer()
+        Dim myStopped As String = myTimer.GetTimerString("Solve")
+        Threading.Thread.Sleep(300)
+        Assert.Equal(myStopped, myTimer.GetTimerString("Solve"))
+        myTimer.StartTimer()
+        Assert.InRange(CDbl(myTimer.GetTimerString("Solve").Split("="c)(1)), 0.1, 0.3)
+    End Sub
+
+    ''' <summary>
     ''' Collects the failed assertions of the code under test.
     ''' </summary>
     Private Class AssertionRecorder

@@ -59,6 +59,10 @@ Public Class DancingLinksTests
         ModuleTest.DL_Test_SetupBoard(myBoard)
         myMatrix = New DL_Board(myBoard)
         Assert.Equal(1, myMatrix.Solve(True))
+        ' Shuffled columns keep the header ring linked both ways and change no count.
+        myMatrix.ShuffleColumns()
+        Assert.True(ModuleTest.DL_CheckStructure(myMatrix))
+        Assert.Equal(1, myMatrix.Solve(True))
         myMatrix.SetValue(0, 0, 8)
         Assert.Equal(0, myMatrix.Solve(True))
         myMatrix.ClearAll()

@@ -46,6 +46,9 @@ Public Class FormMainTests
         myForm.MenuPlay.PerformClick()
         Assert.True(myForm.MenuPlay.Checked)
         Assert.True(myBoard.Cell(0, 2).isStartingValue)
+        ' A given stays when Delete is pressed on it in Play.
+        Type(0, 2, Keys.Delete)
+        Assert.Equal("3", myBoard.Cell(0, 2).CellValue)
         Assert.Equal("1", myBoard.Cell(0, 0).CellValueSolved)
         Type(0, 0, Keys.D1)
         Dim myFile As String = IO.Path.GetTempFileName()
@@ -140,6 +143,8 @@ Public Class FormMainTests
         Type(0, 0, Keys.D1)
         myForm.MenuClearValues.PerformClick()
         Assert.Equal("", myBoard.Cell(0, 0).CellValue)
+        myForm.MenuUndo.PerformClick()
+        Assert.Equal("1", myBoard.Cell(0, 0).CellValue)
         myForm.MenuShowPencilMarks.PerformClick()
     End Sub
 

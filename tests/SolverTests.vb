@@ -119,6 +119,60 @@ Public Class SolverTests
     End Sub
 
     ''' <summary>
+    ''' A unique rectangle whose crossing lines hold both values of the pair only at its own cells,
+    ''' and a value of a block confined to one row, which then leaves the rest of that row. Neither
+    ''' step removes a solution value.
+    ''' </summary>
+    <Theory>
+    <InlineData("rectangle2_both_values.xml", GetType(MethodRectangle2))>
+    <InlineData("intersection_pointing.xml", GetType(MethodIntersection))>
+    Public Sub StepKeepsTheSolutionValues(ByVal myFile As String, ByVal myType As Type)
+        myBoard.ReadFile(ModuleTest.TestFolder() & "\" & myFile)
+        Assert.Equal(1, New DL_Board(myBoard).Solve(True))
+        Dim myMethod As ISudokuSolutionMethod = Activator.CreateInstance(myType, myBoard)
+        myMethod.hasBeenExecuted = False
+        Dim myStep As SudokuStep = myMethod.EliminateNext()
+        Assert.NotNull(myStep)
+        For Each myCell As SudokuAffectedCell In myStep.AffectedCells
+            Assert.True(myCell.NewPV.Contains(myCell.Cell.CellValueSolved))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub XYWingNamesTheCellThatLosesTheValue()
+        myBoard.ReadFile(ModuleTest.TestFolder() & "\xywing.xml")
+        Dim myMethod As ISudokuSolutionMethod = New MethodXYWing(myBoard)
+        myMethod.hasBeenExecuted = False
+        Dim myStep As SudokuStep = myMethod.EliminateNext()
+        Dim myCell As SudokuCell = myStep.AffectedCells(myStep.AffectedCells.Count - 1).Cell
+        Assert.Contains("Cell " & myCell.ToString & " is a buddy to both", myStep.Text)
+    End Sub
+
+    <Fact>
+    Public Sub IterationSolvesThenRevealsOneCellAtATime()
+        myBoard.ReadFile(ModuleTest.TestFolder() & "\naked_single.xml")
+        Dim myIteration As New MethodIteration(myBoard)
+        Assert.True(myIteration.SolveByIteration())
+        Assert.Equal(myBoard.NumberStartingValues, myBoard.NumberFilledValues)
+        Dim myStep As SudokuStep = myIteration.EliminateNext()
+        Assert.Equal(myBoard.NumberStartingValues + 1, myBoard.NumberFilledValues)
+        Assert.Equal(myStep.AffectedCells(0).Cell.CellValueSolved, myStep.AffectedCells(0).Cell.CellValue)
+    End Sub
+
+    ''' <summary>
+    ''' Both trees of a forcing chain are searched for a cell that they share, from the root down.
+    ''' </summary>
+    <Fact>
+    Public Sub ForcingChainFindsTheBranchBothTreesShare()
+        Dim myRoot As New SudokuForcingChain With {.Cell = myBoard.Cell(0, 0)}
+        Dim myShared As SudokuForcingChain = myRoot.AddChildBranch(myBoard.Cell(0, 1), 1).AddChildBranch(myBoard.Cell(0, 2), 2)
+        Dim myOther As New SudokuForcingChain With {.Cell = myBoard.Cell(1, 0)}
+        myOther.AddChildBranch(myBoard.Cell(0, 2), 3)
+        Assert.Same(myShared, myRoot.FindCommonChain(myOther))
+        Assert.Null(myRoot.FindCommonChain(New SudokuForcingChain With {.Cell = myBoard.Cell(8, 8)}))
+    End Sub
+
+    ''' <summary>
     ''' A unique rectangle is made of the cells at the two places both crossing lines share; here a
     ''' third cell of a crossing line also holds the value.
     ''' </summary>
