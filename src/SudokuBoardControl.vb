@@ -998,7 +998,7 @@ Partial Public Class SudokuBoardControl
         'Go forward to the next step
         ClearCellDecoration(OperationScopeEnum.All)
 
-        Dim mySudokuCellControl As SudokuAffectedCell
+        Dim myAffectedCell As SudokuAffectedCell
         Dim myCell As SudokuCellControl
 
         Dim mySudokuCell As SudokuCell
@@ -1010,12 +1010,12 @@ Partial Public Class SudokuBoardControl
         If Not myStep Is Nothing Then
 
 
-            For Each mySudokuCellControl In myStep.AffectedCells
-                myCell = Me(mySudokuCellControl.Cell.IROW, mySudokuCellControl.Cell.ICOL)
+            For Each myAffectedCell In myStep.AffectedCells
+                myCell = Me(myAffectedCell.Cell.IROW, myAffectedCell.Cell.ICOL)
                 ' The value is written only when the step changes it.
-                If Not mySudokuCellControl.PreviousValue.Equals(mySudokuCellControl.NewValue) Then
+                If Not myAffectedCell.PreviousValue.Equals(myAffectedCell.NewValue) Then
                     'Update only on value change
-                    myCell.CellValue = mySudokuCellControl.NewValue
+                    myCell.CellValue = myAffectedCell.NewValue
                     If myCell.isFilled Then
                         myCell.isNewValue = True
                     End If
@@ -1023,9 +1023,9 @@ Partial Public Class SudokuBoardControl
                 ' Removed and added are set differences of the step's own PVs, not of the cell's
                 ' current PV. Previous {2, 5, 7} and new {5} give removed {2, 7} and nothing
                 ' added.
-                myCell.PVRemoved = mySudokuCellControl.PreviousPV And Not mySudokuCellControl.NewPV
-                myCell.PVAdded = mySudokuCellControl.NewPV And Not mySudokuCellControl.PreviousPV
-                myCell.PV = mySudokuCellControl.NewPV
+                myCell.PVRemoved = myAffectedCell.PreviousPV And Not myAffectedCell.NewPV
+                myCell.PVAdded = myAffectedCell.NewPV And Not myAffectedCell.PreviousPV
+                myCell.PV = myAffectedCell.NewPV
             Next
 
             If Not myStep.InvolvedCells Is Nothing Then

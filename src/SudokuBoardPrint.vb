@@ -13,7 +13,7 @@ Public Class SudokuBoardPrint
     Private mySudokuBoardControl As SudokuBoardControl
     Private myFolder As String
     Private myPageBreak As String
-    Private WithEvents myPrintDiaglog As PrintDialog
+    Private WithEvents myPrintDialog As PrintDialog
     Private myFileName As String
     Private myStyleFileName As String
     Private myHTML As String

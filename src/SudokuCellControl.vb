@@ -20,7 +20,7 @@ Partial Public Class SudokuCellControl
     ''' Fired after the model cell and this control both hold the new PV; the first argument after
     ''' the cell is the PV held before the change.
     ''' </summary>
-    Public Event CellPVChanged(ByVal myCell As SudokuCellControl, ByVal myOlldPV As PV, ByVal myNewPV As PV)
+    Public Event CellPVChanged(ByVal myCell As SudokuCellControl, ByVal myOldPV As PV, ByVal myNewPV As PV)
 
 #End Region
 
@@ -87,9 +87,8 @@ Partial Public Class SudokuCellControl
     ''' <returns>Returns -1 if the given Location is not covered by any BlockLocation within the Cell. In all other cases returns the PV Value of the Cell Location covering the given Point.</returns>
     Public Function GetPVFromLocation(ByVal myLocation As Point) As Short
 
-        ' Holds the candidate index 0 to 8 in reading order, not a row number; the digit shown for
-        ' it is index + 1.
-        Dim iRow As Short
+        ' The candidate index 0 to 8 in reading order; the digit shown for it is index + 1.
+        Dim iPVIndex As Short
 
         Dim valueToReturn As Short = -1
 
@@ -108,8 +107,8 @@ Partial Public Class SudokuCellControl
                         If myLocation.Y >= actualLocValue.Y Then
                             If myLocation.Y <= (actualLocValue.Y + Me.PVBlockSize.Height) Then
                                 ' Row 1, column 2 gives 1 * 3 + 2 = 5, the slot for digit 6.
-                                iRow = CShort(iLoopMiniBlockRows * myMiniBlockRows + iLoopMiniBlockColumns)
-                                Return iRow
+                                iPVIndex = CShort(iLoopMiniBlockRows * myMiniBlockRows + iLoopMiniBlockColumns)
+                                Return iPVIndex
                             End If
                         End If
                     End If
@@ -180,7 +179,7 @@ Partial Public Class SudokuCellControl
         ' shown.
         If Me.isEmpty And Me.PencilMarkVisible Then
 
-            Dim iRow As Short
+            Dim iPVIndex As Short
             Dim myPVBrush As SolidBrush
             Dim myPVRemovedBrush As SolidBrush
             Dim myPVAddedBrush As SolidBrush
@@ -202,16 +201,16 @@ Partial Public Class SudokuCellControl
             strFormat.Alignment = StringAlignment.Center
 
             For iLoopMiniBlockRows As Short = 0 To CShort(Me.myMiniBlockRows - 1)
-                For iLoopMiniBlockColums As Short = 0 To CShort(Me.myMiniBlockColumns - 1)
+                For iLoopMiniBlockColumns As Short = 0 To CShort(Me.myMiniBlockColumns - 1)
 
-                    iRow = CShort(iLoopMiniBlockRows * myMiniBlockRows + iLoopMiniBlockColums)
-                    myPVText = CChar(CStr(iRow + 1))
+                    iPVIndex = CShort(iLoopMiniBlockRows * myMiniBlockRows + iLoopMiniBlockColumns)
+                    myPVText = CChar(CStr(iPVIndex + 1))
 
-                    myPVBlockRectangle = New Rectangle(Me.GetPVBlockLocation(iLoopMiniBlockRows, iLoopMiniBlockColums), Me.PVBlockSize)
+                    myPVBlockRectangle = New Rectangle(Me.GetPVBlockLocation(iLoopMiniBlockRows, iLoopMiniBlockColumns), Me.PVBlockSize)
 
                     ' Each slot is filled with its own candidate colour, so this background
                     ' carries the added or removed highlight.
-                    Dim myBrush As SolidBrush = New SolidBrush(Me.PVColor(iRow))
+                    Dim myBrush As SolidBrush = New SolidBrush(Me.PVColor(iPVIndex))
 
                     ' Highlighting is switched off by comparing colour values, so any slot whose
                     ' colour equals the added or removed colour is drawn in the cell colour.

@@ -16,7 +16,7 @@ Partial Public Class SudokuCellList
     ''' <summary>
     ''' Column labels take the letter at Index, so index 0 gives the first character.
     ''' </summary>
-    Private Const ALPHABET As String = "ABCDEFGHIJKLMNOPQRSTYVWXYZ"
+    Private Const ALPHABET As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
     Private myValuePositions() As PV
     Private myXBlocks As SudokuTripletList
     Private myXRows As SudokuTripletList

@@ -161,10 +161,10 @@ Public Class SudokuForcingChain
         Dim myStartingChain As SudokuForcingChain = Me
         ' Returns this node when the other chain's tree contains its cell, else the first such
         ' node below it.
-        Dim myteststartch As SudokuForcingChain = myOtherChain.Find(myStartingChain.Cell)
+        Dim myMatchingChain As SudokuForcingChain = myOtherChain.Find(myStartingChain.Cell)
 
-        If myteststartch Is Nothing = False Then
-            myOtherChain = myteststartch
+        If myMatchingChain Is Nothing = False Then
+            myOtherChain = myMatchingChain
             Return myStartingChain
         End If
 

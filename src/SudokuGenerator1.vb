@@ -183,15 +183,15 @@ Public Class SudokuGenerator1
         Dim myPair As SudokuPair = Nothing
         Dim valueCell1 As Integer
         Dim valueCell2 As Integer
-        Dim ISEF As Integer, ICOF As Integer
+        Dim iMirrorRow As Integer, iMirrorCol As Integer
         Do While myPair Is Nothing
             ' Requires at least one empty cell; an empty list makes Item(0) throw.
             index = Int(Rnd() * myEmptyCells.Count())
             myCell1 = myEmptyCells.Item(index)
             ' Mirrors through the centre so givens stay point-symmetric: (1,2) pairs with (7,6).
-            ISEF = 8 - myCell1.IROW
-            ICOF = 8 - myCell1.ICOL
-            myCell2 = mySudokuboard.Cell(ISEF, ICOF)
+            iMirrorRow = 8 - myCell1.IROW
+            iMirrorCol = 8 - myCell1.ICOL
+            myCell2 = mySudokuboard.Cell(iMirrorRow, iMirrorCol)
 
 
             valueCell1 = GetNextValue(myCell1)
@@ -370,7 +370,7 @@ Public Class SudokuGenerator1
     Private Function GetDifficultyDirectory(ByVal myDifficulty As Integer) As String
         Return SudokuSolver.GetDifficultyDirectory(myDifficulty)
     End Function
-    Public Function LowestDiffcultyThatRequiresMoreFiles() As Integer
+    Public Function LowestDifficultyThatRequiresMoreFiles() As Integer
         Dim i As Integer
         ' Compares against Globals.FilesKeep. Difficulties start at 1, so slot 0 is passed over. If
         ' every slot is full, the loop ends with i one past the upper bound, so six slots (0 to 5)

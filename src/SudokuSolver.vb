@@ -11,10 +11,10 @@ Public Class SudokuSolver
 
     Friend WithEvents myMethodConfirm As MethodConfirm
     Friend WithEvents myMethodGameRules As MethodGameRules
-    Friend WithEvents myMethodNakenSingle As MethodNakedSingle
+    Friend WithEvents myMethodNakedSingle As MethodNakedSingle
     Friend WithEvents myMethodHiddenSingle As MethodHiddenSingle
     Friend WithEvents myMethodIntersection As MethodIntersection
-    Friend WithEvents myMethodNakenPair As MethodNakedPair
+    Friend WithEvents myMethodNakedPair As MethodNakedPair
     Friend WithEvents myMethodHiddenPair As MethodHiddenPair
     Friend WithEvents myMethodNakedChain As MethodNakedChain
     Friend WithEvents myMethodHiddenChain As MethodHiddenChain
@@ -43,14 +43,14 @@ Public Class SudokuSolver
         AddSolutionMethod(myMethodConfirm)
         myMethodGameRules = New MethodGameRules(mySudokuBoard)
         AddSolutionMethod(myMethodGameRules)
-        myMethodNakenSingle = New MethodNakedSingle(mySudokuBoard)
-        AddSolutionMethod(myMethodNakenSingle)
+        myMethodNakedSingle = New MethodNakedSingle(mySudokuBoard)
+        AddSolutionMethod(myMethodNakedSingle)
         myMethodHiddenSingle = New MethodHiddenSingle(mySudokuBoard)
         AddSolutionMethod(myMethodHiddenSingle)
         myMethodIntersection = New MethodIntersection(mySudokuBoard)
         AddSolutionMethod(myMethodIntersection)
-        myMethodNakenPair = New MethodNakedPair(mySudokuBoard)
-        AddSolutionMethod(myMethodNakenPair)
+        myMethodNakedPair = New MethodNakedPair(mySudokuBoard)
+        AddSolutionMethod(myMethodNakedPair)
         myMethodHiddenPair = New MethodHiddenPair(mySudokuBoard)
         AddSolutionMethod(myMethodHiddenPair)
         myMethodNakedChain = New MethodNakedChain(mySudokuBoard)

@@ -26,10 +26,10 @@ Public Class SudokuSolver2
     ' ========================================================
     ' Standard methods
     ' ========================================================
-    Friend WithEvents myMethodNakenSingle As MethodNakedSingle
+    Friend WithEvents myMethodNakedSingle As MethodNakedSingle
     Friend WithEvents myMethodHiddenSingle As MethodHiddenSingle
     Friend WithEvents myMethodIntersection As MethodIntersection
-    Friend WithEvents myMethodNakenPair As MethodNakedPair
+    Friend WithEvents myMethodNakedPair As MethodNakedPair
     Friend WithEvents myMethodHiddenPair As MethodHiddenPair
 
     ' ========================================================
@@ -67,8 +67,8 @@ Public Class SudokuSolver2
     ' This variable will be set to true after the first Sudoku-game
     ' has been tried to be solved. This is so, because when using the .SolveNext-functionality
     ' only the first time we want to have the Special GameRules method to be applied. All other times
-    ' we move right to the first standard method - NakenSingle. So after the first time solving
-    ' the same problem and hitting the Solve button again, we'll start applying the NakenSingle-
+    ' we move right to the first standard method - NakedSingle. So after the first time solving
+    ' the same problem and hitting the Solve button again, we'll start applying the NakedSingle-
     ' Method right away.
     ' ========================================================
 
@@ -88,8 +88,8 @@ Public Class SudokuSolver2
         Me.myMethodGameRules = New MethodGameRules(Me.mySudokuBoard)
 
         ' Standard methods Difficulty() = 1 and upwards
-        Me.myMethodNakenSingle = New MethodNakedSingle(Me.mySudokuBoard)
-        Me.AddSolutionMethod(Me.myMethodNakenSingle)
+        Me.myMethodNakedSingle = New MethodNakedSingle(Me.mySudokuBoard)
+        Me.AddSolutionMethod(Me.myMethodNakedSingle)
 
         Me.myMethodHiddenSingle = New MethodHiddenSingle(Me.mySudokuBoard)
         Me.AddSolutionMethod(Me.myMethodHiddenSingle)
@@ -97,8 +97,8 @@ Public Class SudokuSolver2
         Me.myMethodIntersection = New MethodIntersection(Me.mySudokuBoard)
         Me.AddSolutionMethod(Me.myMethodIntersection)
 
-        Me.myMethodNakenPair = New MethodNakedPair(Me.mySudokuBoard)
-        Me.AddSolutionMethod(Me.myMethodNakenPair)
+        Me.myMethodNakedPair = New MethodNakedPair(Me.mySudokuBoard)
+        Me.AddSolutionMethod(Me.myMethodNakedPair)
 
         Me.myMethodHiddenPair = New MethodHiddenPair(Me.mySudokuBoard)
         Me.AddSolutionMethod(Me.myMethodHiddenPair)
