@@ -292,7 +292,6 @@ Public Class DL_Dancer
     ''' </summary>
     Public Function AddRow(ByVal i As Integer, ByVal j As Integer) As DL_Row
         Dim c1 As DL_Column = FindColumn(j)
-        Dim i1 As Integer = i - 1
 
         Dim r As New DL_Row(i)
         Dim n As New DL_Node(r)

@@ -47,7 +47,6 @@ Public MustInherit Class MethodBaseRectangles
             myRow = eRows.Current
             myRectangle = New SudokuCellList
             myWXPair = New SudokuCellList
-            myWXPair = New SudokuCellList
 
             eCell = myRow.GetEnumerator
             Do While eCell.MoveNext

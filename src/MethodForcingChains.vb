@@ -158,11 +158,11 @@ Public Class MethodForcingChains
     ''' neither, the first candidate is returned.
     ''' </summary>
     Private Function GetOtherValue(ByVal myCell As SudokuCell, ByVal myValue As Integer) As Integer
-        If CInt(myValue) = CInt(myCell.PossibleValues(0)) Then
-            Return CInt(myCell.PossibleValues(1))
+        If myValue = myCell.PossibleValues(0) Then
+            Return myCell.PossibleValues(1)
         End If
 
-        Return CInt(myCell.PossibleValues(0))
+        Return myCell.PossibleValues(0)
 
     End Function
 
@@ -292,8 +292,7 @@ Public Class MethodForcingChains
 
     Public Overrides Property Name() As String
         Get
-            Dim s As String = "Forcing Chains"
-            Return s
+            Return "Forcing Chains"
         End Get
         Set(ByVal value As String)
 

@@ -124,8 +124,7 @@ Public Class MethodGameRules
 
     Public Property Name() As String Implements ISudokuSolutionMethod.Name
         Get
-            Dim s As String = "Game Rules"
-            Return s
+            Return "Game Rules"
         End Get
         Set(ByVal value As String)
 

@@ -159,12 +159,12 @@ Partial Public Class MethodHiddenChain
     ''' Union of the cells each value may occupy, starting from an empty set.
     ''' </summary>
     Private Function ORPositions(ByVal myValueList As PV, ByVal myRow As SudokuCellList) As PV
-        Dim myOrValue As Object
+        Dim myOrValue As Integer
         Dim myOR As New PV("")
 
         ' For all other entries
         For Each myOrValue In myValueList
-            myOR = myOR Or CType(myRow.ValuePositions(myOrValue), PV)
+            myOR = myOR Or myRow.ValuePositions(myOrValue)
         Next
 
         ' Return the combined positions
@@ -226,8 +226,7 @@ Partial Public Class MethodHiddenChain
 
     Public Overrides Property Name() As String
         Get
-            Dim s As String = "Hidden Chain"
-            Return s
+            Return "Hidden Chain"
         End Get
         Set(ByVal value As String)
 

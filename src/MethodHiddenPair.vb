@@ -23,8 +23,7 @@ Public Class MethodHiddenPair
 
     Public Overrides Property Name() As String
         Get
-            Dim s As String = "Hidden Pair"
-            Return s
+            Return "Hidden Pair"
         End Get
         Set(ByVal value As String)
 

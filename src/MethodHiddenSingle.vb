@@ -206,8 +206,7 @@ Partial Public Class MethodHiddenSingle
 
     Public Overrides Property Name() As String
         Get
-            Dim s As String = "Hidden Single"
-            Return s
+            Return "Hidden Single"
         End Get
         Set(ByVal value As String)
 

@@ -28,7 +28,6 @@ Public Class MethodIteration
     ''' only on success.
     ''' </summary>
     Public Function SolveByIteration() As Boolean
-        Dim t1 As Double = DateAndTime.Timer
         Dim CellValue As String
         Dim Success As Boolean = False
         mySudokuBoard.Clear()
@@ -82,7 +81,6 @@ Solve:
             mySudokuBoard.Clear()
         End If
 EndPoint:
-        Dim t2 As Long = DateAndTime.Timer
         Return Success
     End Function
 

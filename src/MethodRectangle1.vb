@@ -75,7 +75,7 @@ Public Class MethodRectangle1 : Inherits MethodBaseRectangles
             myRectangle = eRows.Current()
 
             ' pvDiagnally shows in [2] and [3]
-            If CInt(myRectangle(2).PossibleValues.Count + myRectangle(3).PossibleValues.Count) = 5 Then
+            If myRectangle(2).PossibleValues.Count + myRectangle(3).PossibleValues.Count = 5 Then
 
                 ' Get whichever is larger
                 If myRectangle(2).PossibleValues.Count = 3 Then

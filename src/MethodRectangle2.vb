@@ -70,7 +70,7 @@ Public Class MethodRectangle2 : Inherits MethodBaseRectangles
             If (xPV.Count = 3 And myRectangle(3).PossibleValues.Count = 3) Then
 
                 ' Check [2] and [3] for commonality
-                myPV = CType(myRectangle(2).PossibleValues And myRectangle(3).PossibleValues, PV)
+                myPV = myRectangle(2).PossibleValues And myRectangle(3).PossibleValues
 
                 ' If there are 3 Possible Values that are the same in each then these are the
                 ' Possible Values holding true for a Rectangle
@@ -111,7 +111,7 @@ Public Class MethodRectangle2 : Inherits MethodBaseRectangles
         Dim myStr As String = ".  "
 
         ' Get the PV to be deleted
-        myPV = CType((zCell.PossibleValues And Not wCell.PossibleValues), PV)
+        myPV = zCell.PossibleValues And Not wCell.PossibleValues
         cDeletePV = CType(myPV.ToString, Char)
 
         ' Get all affected cells

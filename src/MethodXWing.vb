@@ -187,7 +187,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
         myValuePosition = New PV("")
         While myRowEnum.MoveNext
             myRow = myRowEnum.Current
-            myValuePosition = CType((myValuePosition Or myRow.ValuePositions(iValue)), PV)
+            myValuePosition = myValuePosition Or myRow.ValuePositions(iValue)
         End While
 
         Return myValuePosition
@@ -297,7 +297,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
                     With myAffectedCell
                         .PreviousPV = myInvolvedCell.PossibleValues
                         ' Only myCValue is taken out; the other PVs are kept.
-                        .NewPV = CType((myInvolvedCell.PossibleValues And Not myPV), PV)
+                        .NewPV = myInvolvedCell.PossibleValues And Not myPV
                     End With
 
                     ' Cells that did not hold the value are not recorded.
@@ -307,7 +307,7 @@ Public Class MethodXWing : Inherits MethodBaseValuePositions
                         myAffectedCell.Cell = myInvolvedCell
 
                         ' All tests have been passed, so register the solve step to celebrate
-                        myInvolvedCell.PossibleValues = CType(myAffectedCell.NewPV, PV)
+                        myInvolvedCell.PossibleValues = myAffectedCell.NewPV
 
                         ' add the step to the solution
                         DeletePVs.AffectedCells.Add(myAffectedCell)

@@ -300,16 +300,6 @@ Partial Public Class SudokuBoardControl
         Dim myLocation As Point
         Dim myCellSize, mySuggestedSize As Size
 
-        'The minimum horizontal margin between the cells (in pixels)
-        Dim iHorizontalMargin As Int16 = 12
-
-        'Store ratio relating minimum horizontal margin between cells to row, column
-        ' and block borders.
-        Dim iHorizontalMarginRatio As Int32
-
-        'The vertical and horizontal lengths will be the same.
-        Dim iVerticalMarginRatio As Int32
-
         'Font Size of each cell
         Dim myFont As Font
         Dim iFontSize As Int16
@@ -707,7 +697,6 @@ Partial Public Class SudokuBoardControl
 
         Dim myCurrentCell As SudokuCellControl
         myCurrentCell = CurrentCell
-        Dim myCellIndex As Int16
 
         If e.KeyCode = Windows.Forms.Keys.Down And (Not (e.Control Or e.Shift)) Then
             'Go down one cell

@@ -34,15 +34,13 @@ Partial Public Class SudokuCellList
         Get
             Dim myValuePosition As PV = Nothing
             If (PV.isLegal(myChar)) Then
-                Dim myIndex1 As Object = PV.LegalCharacters.IndexOf(myChar)
-                myValuePosition = myValuePositions(myIndex1)
+                myValuePosition = myValuePositions(PV.LegalCharacters.IndexOf(myChar))
             End If
             Return myValuePosition
         End Get
         Set(ByVal Value As PV)
             If (PV.isLegal(myChar)) Then
-                Dim myIndex1 As Object = PV.LegalCharacters.IndexOf(myChar)
-                myValuePositions(myIndex1) = Value
+                myValuePositions(PV.LegalCharacters.IndexOf(myChar)) = Value
             End If
         End Set
     End Property
@@ -90,8 +88,7 @@ Partial Public Class SudokuCellList
     ''' </summary>
     Public Property [ValuePositions](ByVal myValueIndex As Integer) As PV
         Get
-            Dim myValuePosition As PV = myValuePositions(myValueIndex)
-            Return myValuePosition
+            Return myValuePositions(myValueIndex)
         End Get
         Set(ByVal Value As PV)
             myValuePositions(myValueIndex) = Value
@@ -261,7 +258,6 @@ Partial Public Class SudokuCellList
     ''' lists in another order compare unequal, and two empty lists compare equal.
     ''' </summary>
     Public Overloads Shared Function Equal(ByVal myList1 As List(Of SudokuCellList), ByVal myList2 As List(Of SudokuCellList)) As Boolean
-        Dim myBool As Boolean = False
         If (myList1.Count = myList2.Count) Then
             Dim i As Integer
             For i = 0 To myList1.Count - 1
@@ -271,7 +267,7 @@ Partial Public Class SudokuCellList
             Next i
             Return True
         Else
-            Return myBool
+            Return False
         End If
     End Function
 
@@ -312,8 +308,7 @@ Partial Public Class SudokuCellList
     ''' </summary>
     Public Property LastItem() As SudokuCell
         Get
-            Dim myCell1 As SudokuCell = Me(Me.Count - 1)
-            Return myCell1
+            Return Me(Me.Count - 1)
         End Get
         Set(ByVal Value As SudokuCell)
             If (Count = 0) Then
@@ -348,8 +343,7 @@ Partial Public Class SudokuCellList
         Return myCell1
     End Function
     Public Function Peek() As SudokuCell
-        Dim myCell1 As SudokuCell = Me(Me.Count - 1)
-        Return myCell1
+        Return Me(Me.Count - 1)
     End Function
     Public Sub Push(ByVal myCell As SudokuCell)
         Me.Add(myCell)

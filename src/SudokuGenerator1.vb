@@ -311,7 +311,6 @@ Public Class SudokuGenerator1
     End Property
     Friend Function SaveSudokuBoardIfKeeper(ByVal myDifficulty As Integer) As Boolean
         If MoreFilesNeeded(myDifficulty) Then
-            Dim mySolutionmethodname As String = SolutionMethodName(myDifficulty)
             Dim myDirectoryName As String = GetDifficultyDirectory(myDifficulty)
 
             CreateDirectory(myDirectoryName)
@@ -363,7 +362,7 @@ Public Class SudokuGenerator1
             Return myStartingCells.Count
         End Get
     End Property
-    Public Function GetPuzzleFileName(ByVal mySkillLevel As Integer)
+    Public Function GetPuzzleFileName(ByVal mySkillLevel As Integer) As String
         Return SudokuSolver.GetPuzzleFileName(mySkillLevel)
     End Function
 

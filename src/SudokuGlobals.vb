@@ -197,7 +197,7 @@ Class SudokuGlobals
         FormMainWidth = 0
         FilesKeep = 100
         SkillLevel = SkillLevelEnum.Easy
-        CurrentPuzzleFolder = CStr(0)
+        CurrentPuzzleFolder = "0"
         SymmetricPuzzles = True
         DataFolder = ""
         LicenseKey = ""

@@ -123,9 +123,7 @@ Public Class SudokuSolver
 
     'Finds and eliminates next pencil mark based on SudokuSolutionMethods
     Public Function EliminateNext() As SudokuStep
-        Dim mySudokuStep As SudokuStep
-        mySudokuStep = EliminateOnce()
-        Return mySudokuStep
+        Return EliminateOnce()
     End Function
 
     Public Function FillOneCell() As SudokuStep
@@ -238,8 +236,7 @@ Public Class SudokuSolver
 
 
     Public Function SetOnlyValidPencilMarks() As SudokuStep
-        Dim mySudokuStep As New SudokuStep
-        mySudokuStep = myMethodGameRules.SetOnlyValidPencilMarks
+        Dim mySudokuStep As SudokuStep = myMethodGameRules.SetOnlyValidPencilMarks
         If mySudokuStep IsNot Nothing AndAlso mySudokuStepList IsNot Nothing Then
             mySudokuStepList.Add(mySudokuStep)
             mySudokuStep.Index = mySudokuStepList.IndexOf(mySudokuStep)
@@ -248,8 +245,7 @@ Public Class SudokuSolver
     End Function
 
     Public Function DeleteAllPencilMarks() As SudokuStep
-        Dim mySudokuStep As New SudokuStep
-        mySudokuStep = myMethodGameRules.DeleteAllPencilMarks
+        Dim mySudokuStep As SudokuStep = myMethodGameRules.DeleteAllPencilMarks
         If mySudokuStep IsNot Nothing AndAlso mySudokuStepList IsNot Nothing Then
             mySudokuStepList.Add(mySudokuStep)
             mySudokuStep.Index = mySudokuStepList.IndexOf(mySudokuStep)
@@ -258,8 +254,7 @@ Public Class SudokuSolver
     End Function
 
     Public Function SetAllPencilMarks() As SudokuStep
-        Dim mySudokuStep As New SudokuStep
-        mySudokuStep = myMethodGameRules.SetAllPencilMarks
+        Dim mySudokuStep As SudokuStep = myMethodGameRules.SetAllPencilMarks
         If mySudokuStep IsNot Nothing AndAlso mySudokuStepList IsNot Nothing Then
             mySudokuStepList.Add(mySudokuStep)
             mySudokuStep.Index = mySudokuStepList.IndexOf(mySudokuStep)
@@ -353,7 +348,7 @@ Public Class SudokuSolver
     ''' Returns the path of the first .xml file found in the folder for a random difficulty. Returns
     ''' "" if all 10 draws hit empty folders.
     ''' </summary>
-    Public Function GetPuzzleFileName(ByVal mySkillLevel As SkillLevelEnum) As Object
+    Public Function GetPuzzleFileName(ByVal mySkillLevel As SkillLevelEnum) As String
         GetPuzzleFileName = ""
 
         'Set maxDifficulty

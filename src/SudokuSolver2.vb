@@ -310,9 +310,7 @@ Exit_Function:
     End Function
 
     Public Function SetOnlyValidPencilMarks() As SudokuStep
-        Dim myStep As New SudokuStep
-
-        myStep = Me.myMethodGameRules.SetOnlyValidPencilMarks
+        Dim myStep As SudokuStep = Me.myMethodGameRules.SetOnlyValidPencilMarks
 
         If Not myStep Is Nothing AndAlso Not Me.mySudokuStepList Is Nothing Then
             Me.mySudokuStepList.Add(myStep)
@@ -324,9 +322,7 @@ Exit_Function:
     End Function
 
     Public Function DeleteAllPencilMarks() As SudokuStep
-        Dim myStep As New SudokuStep
-
-        myStep = Me.myMethodGameRules.DeleteAllPencilMarks
+        Dim myStep As SudokuStep = Me.myMethodGameRules.DeleteAllPencilMarks
 
         If Not myStep Is Nothing AndAlso Not Me.mySudokuStepList Is Nothing Then
             Me.mySudokuStepList.Add(myStep)
@@ -339,9 +335,7 @@ Exit_Function:
 
     Public Function SetAllPencilMarks() As SudokuStep
 
-        Dim myStep As New SudokuStep
-
-        myStep = Me.myMethodGameRules.SetAllPencilMarks
+        Dim myStep As SudokuStep = Me.myMethodGameRules.SetAllPencilMarks
 
         If Not myStep Is Nothing AndAlso Not Me.mySudokuStepList Is Nothing Then
             Me.mySudokuStepList.Add(myStep)
@@ -428,7 +422,7 @@ Exit_Function:
         End If
     End Function 'CompareByDifficulty
 
-    Public Function GetPuzzleFileName(ByVal mySkillLevel As SkillLevelEnum)
+    Public Function GetPuzzleFileName(ByVal mySkillLevel As SkillLevelEnum) As String
         'returns the name of one of the puzzles to be used
         Dim myDifficulty As Integer = GetDifficultyFromSkillLevel(mySkillLevel)
         Dim myDifficultyLevelBottomLimit As Integer
@@ -442,7 +436,7 @@ Exit_Function:
             myDifficultyLevelBottomLimit = GetDifficultyFromSkillLevel(CType(mySkillLevel - 1, SkillLevelEnum)) + 1
         End If
 
-        Dim myPuzzleFileName As Object = ""
+        Dim myPuzzleFileName As String = ""
 
         ' Up to 10 random picks; if none of their folders holds an xml file, the empty string is
         ' returned.

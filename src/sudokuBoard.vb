@@ -44,8 +44,6 @@ Public Class SudokuBoard
         ' if neccesary this is where i would insert sub sudoku logic, i think it would 
         ' insert extra boxes in this function as paralell structures to Blocks (Like jigsaw)
         ' i'm not going to write that though
-        Dim jRow As Integer
-        Dim kCol As Integer
         Dim rbIndex As Integer
         Dim mySudokuCell As SudokuCell
 
@@ -358,7 +356,7 @@ ErrorHandler:
     Function NumberFilledValues() As Integer
         NumberFilledValues = 0
         For Each mySudokuCell As SudokuCell In myCells
-            If (mySudokuCell.isFilled AndAlso mySudokuCell.isFilled) Then
+            If mySudokuCell.isFilled Then
                 NumberFilledValues += 1
             End If
         Next
