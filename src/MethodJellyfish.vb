@@ -34,8 +34,7 @@ Public Class MethodJellyfish
             hasBeenExecuted = True
         End If
         Dim mySudokuStep As SudokuStep = Nothing
-        If Not Active Then
-        Else
+        If Active Then
             ' DoXWing is called right after this, so nChain is set to 4 on every call.
             nChain = 4
             mySudokuStep = DoXWing()

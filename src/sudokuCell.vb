@@ -310,9 +310,9 @@ Public Class SudokuCell
 
     ReadOnly Property IROW() As Integer
         Get
-            ' Without a row list, False converts to 0, the same as the first row. ICOL and IBLOCK
-            ' do the same.
-            If Me.Row Is Nothing Then Return False Else Return Me.Row.Index
+            ' Without a row list this gives 0, the same as the first row. ICOL and IBLOCK do the
+            ' same.
+            If Me.Row Is Nothing Then Return 0 Else Return Me.Row.Index
 
         End Get
     End Property
@@ -327,7 +327,7 @@ Public Class SudokuCell
 
     ReadOnly Property ICOL() As Integer
         Get
-            If Me.Column Is Nothing Then Return False Else Return Me.Column.Index
+            If Me.Column Is Nothing Then Return 0 Else Return Me.Column.Index
         End Get
     End Property
 
@@ -340,7 +340,7 @@ Public Class SudokuCell
     End Property
     ReadOnly Property IBLOCK() As Integer
         Get
-            If Me.Block Is Nothing Then Return False Else Return Me.Block.Index
+            If Me.Block Is Nothing Then Return 0 Else Return Me.Block.Index
         End Get
 
     End Property
