@@ -31,10 +31,10 @@ Public Class DL_Board
             For iCol = 0 To SUDOKU_SIZE - 1
                 myValues(iRow, iCol) = -1
                 For iVal = 0 To SUDOKU_SIZE - 1
-                    Dim myRow As DL_Row = AddRow(RowNumber(iRow, iCol, iVal), 1 + iRow * 9 + iCol)
-                    AddRight(82 + iRow * 9 + iVal)
-                    AddRight(163 + iCol * 9 + iVal)
-                    AddRight(244 + myRow.iBlock * 9 + iVal)
+                    Dim myRow As DL_Row = AddRow(RowNumber(iRow, iCol, iVal), 1 + iRow * SUDOKU_SIZE + iCol)
+                    AddRight(82 + iRow * SUDOKU_SIZE + iVal)
+                    AddRight(163 + iCol * SUDOKU_SIZE + iVal)
+                    AddRight(244 + myRow.iBlock * SUDOKU_SIZE + iVal)
                     myRows(myRow.i) = myRow
                 Next
             Next
@@ -48,7 +48,7 @@ Public Class DL_Board
     End Sub
 
     Private Shared Function RowNumber(ByVal iRow As Integer, ByVal iCol As Integer, ByVal iVal As Integer) As Integer
-        Return 1 + iRow * 81 + iCol * 9 + iVal
+        Return 1 + iRow * SUDOKU_SIZE * SUDOKU_SIZE + iCol * SUDOKU_SIZE + iVal
     End Function
 
     Default Public ReadOnly Property Item(ByVal iRow As Integer, ByVal iCol As Integer, ByVal iVal As Integer) As DL_Row
@@ -62,7 +62,7 @@ Public Class DL_Board
     ''' </summary>
     Public ReadOnly Property Cell(ByVal iRow As Integer, ByVal iCol As Integer) As DL_Column
         Get
-            Return myColumns(1 + iRow * 9 + iCol)
+            Return myColumns(1 + iRow * SUDOKU_SIZE + iCol)
         End Get
     End Property
 

@@ -209,7 +209,7 @@ Public Class DL_Dancer
     End Function
 
     Private Function GetRandomColumn() As DL_Column
-        Dim i As Integer = 1 + Int(Rnd(1) * 81 * 4)
+        Dim i As Integer = 1 + Int(Rnd(1) * NumCols)
         GetRandomColumn = h.Right
         Do While i > 0
             i -= 1

@@ -11,7 +11,7 @@ Public Class MethodColoring
     ''' Candidate indices run 0 to 8, and the value shown and placed is iValue + 1, so index 3 means
     ''' 4.
     ''' </summary>
-    Private nPOSSIBLEVALUES As Integer = 9
+    Private nPOSSIBLEVALUES As Integer = PV.LegalCharacters.Length
     Private myRCBList As List(Of SudokuCellList)
     Private iValue As Integer
     Private myChain As SudokuCellList

@@ -1,7 +1,7 @@
 Public Class MethodForcingChains
     Inherits MethodBaseDoubles
 
-    Private nPOSSIBLEVALUES As Integer = 9
+    Private nPOSSIBLEVALUES As Integer = PV.LegalCharacters.Length
     Private myStep As SudokuStep
     ''' <summary>
     ''' Used to avoid unneccessary string concatenations during generation

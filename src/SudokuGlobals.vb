@@ -129,10 +129,9 @@ Class SudokuGlobals
             szInstallationFolder = GetPath(szInstallationFolder)
             If szInstallationFolder.Contains(szExe) Then
                 Dim nIndex As Integer = szInstallationFolder.IndexOf(szExe)
-                ' 10 is the length of szExe, so change both together. Contains is case-sensitive
-                ' and only the first match is cut: a folder ending in \Game\bin\Debug becomes one
-                ' ending in \Game.
-                szInstallationFolder = szInstallationFolder.Remove(nIndex, 10)
+                ' Contains is case-sensitive and only the first match is cut: a folder ending in
+                ' \Game\bin\Debug becomes one ending in \Game.
+                szInstallationFolder = szInstallationFolder.Remove(nIndex, szExe.Length)
             End If
             Return szInstallationFolder
         End Get

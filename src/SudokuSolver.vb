@@ -293,9 +293,9 @@ Public Class SudokuSolver
             ' hardest step index.
             mySudokuStep = myNewStep
         Loop
-        ' 81 is a full 9x9 board. On an unsolved board, Nothing is returned even though the steps
-        ' found have already been applied and logged.
-        If SudokuBoard.NumberFilledValues = 81 Then
+        ' On an unsolved board, Nothing is returned even though the steps found have already been
+        ' applied and logged.
+        If SudokuBoard.NumberFilledValues = SudokuBoard.Cells.Count Then
             Return mySudokuStep
         End If
         Return Nothing

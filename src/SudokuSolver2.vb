@@ -371,7 +371,7 @@ Exit_Function:
 
         ' Steps are applied and recorded even when the board stays unsolved, but then Nothing is
         ' returned instead of the last step.
-        If Me.SudokuBoard.NumberFilledValues = 81 Then
+        If Me.SudokuBoard.NumberFilledValues = Me.SudokuBoard.Cells.Count Then
             Return myItem
         End If
 
