@@ -118,33 +118,33 @@ Public Class MethodColoring
     ''' visited. The first step found ends the search.
     ''' </summary>
     Private Function FollowChain(ByVal myCell As SudokuCell) As SudokuStep
-        Dim EliminateNext As SudokuStep = Nothing
+        Dim myStep As SudokuStep = Nothing
 
         If myExaminedRCBs.Contains(myCell.Row) = False Then
-            EliminateNext = FollowChain(myCell.Row)
-            If Not EliminateNext Is Nothing Then
-                Return EliminateNext
+            myStep = FollowChain(myCell.Row)
+            If Not myStep Is Nothing Then
+                Return myStep
             End If
         End If
         If myExaminedRCBs.Contains(myCell.Column) = False Then
-            EliminateNext = FollowChain(myCell.Column)
-            If Not EliminateNext Is Nothing Then
-                Return EliminateNext
+            myStep = FollowChain(myCell.Column)
+            If Not myStep Is Nothing Then
+                Return myStep
             End If
         End If
         If myExaminedRCBs.Contains(myCell.Block) = False Then
-            EliminateNext = FollowChain(myCell.Block)
-            If Not EliminateNext Is Nothing Then
-                Return EliminateNext
+            myStep = FollowChain(myCell.Block)
+            If Not myStep Is Nothing Then
+                Return myStep
             End If
         End If
 
-        Return EliminateNext
+        Return myStep
 
     End Function
 
     Private Function FollowChain(ByVal myRCB As SudokuCellList) As SudokuStep
-        Dim EliminateNext As SudokuStep = Nothing
+        Dim myStep As SudokuStep = Nothing
         Dim myLink As SudokuCellList
         ' The unit is marked before the count test, so a unit without exactly two positions is
         ' never revisited for this value either. This also ends the recursion when the chain
@@ -158,14 +158,14 @@ Public Class MethodColoring
                     myLink(0).CellColor = SudokuCellColor.Blue
                     myLink(1).CellColor = SudokuCellColor.Red
                     myChain.AddRange(myLink)
-                    EliminateNext = FollowChain(myLink(0))
-                    If EliminateNext Is Nothing Then
-                        EliminateNext = FollowChain(myLink(1))
-                        If Not EliminateNext Is Nothing Then
-                            Return EliminateNext
+                    myStep = FollowChain(myLink(0))
+                    If myStep Is Nothing Then
+                        myStep = FollowChain(myLink(1))
+                        If Not myStep Is Nothing Then
+                            Return myStep
                         End If
                     Else
-                        Return EliminateNext
+                        Return myStep
                     End If
 
                 ' One position is coloured, so the other must take the opposite colour. If that
@@ -186,14 +186,14 @@ Public Class MethodColoring
                         ' Added last because GetDescriptiveText1 takes the final chain cell as the
                         ' conflict cell.
                         myChain.Add(myCompatibleCell)
-                        EliminateNext = SetCellValues(myColoredCell.CellColor)
-                        Return EliminateNext
+                        myStep = SetCellValues(myColoredCell.CellColor)
+                        Return myStep
                     Else
                         myCompatibleCell.CellColor = OppositeColor(myColoredCell.CellColor)
                         myChain.Add(myCompatibleCell)
-                        EliminateNext = FollowChain(myCompatibleCell)
-                        If Not EliminateNext Is Nothing Then
-                            Return EliminateNext
+                        myStep = FollowChain(myCompatibleCell)
+                        If Not myStep Is Nothing Then
+                            Return myStep
                         End If
                     End If
 
@@ -207,7 +207,7 @@ Public Class MethodColoring
             End Select
 
         End If
-        Return EliminateNext
+        Return myStep
     End Function
 
 
@@ -433,44 +433,44 @@ Public Class MethodColoring
     ''' examined again here. Stops at the first step.
     ''' </summary>
     Private Function ExamineRCBsFromChain() As SudokuStep
-        Dim EliminateNext As SudokuStep = Nothing
+        Dim myStep As SudokuStep = Nothing
         Dim myExaminedRCBs As New List(Of SudokuCellList)
         For Each myCell As SudokuCell In myChain
             Dim myRCB As SudokuCellList
             myRCB = myCell.Row
             If myExaminedRCBs.Contains(myRCB) = False Then
-                EliminateNext = ExamineUncoloredCells(myRCB)
+                myStep = ExamineUncoloredCells(myRCB)
                 myExaminedRCBs.Add(myRCB)
-                If Not EliminateNext Is Nothing Then
+                If Not myStep Is Nothing Then
                     Exit For
                 End If
             End If
 
             myRCB = myCell.Column
             If myExaminedRCBs.Contains(myRCB) = False Then
-                EliminateNext = ExamineUncoloredCells(myRCB)
+                myStep = ExamineUncoloredCells(myRCB)
                 myExaminedRCBs.Add(myRCB)
-                If Not EliminateNext Is Nothing Then
+                If Not myStep Is Nothing Then
                     Exit For
                 End If
             End If
 
             myRCB = myCell.Block
             If myExaminedRCBs.Contains(myRCB) = False Then
-                EliminateNext = ExamineUncoloredCells(myRCB)
+                myStep = ExamineUncoloredCells(myRCB)
                 myExaminedRCBs.Add(myRCB)
-                If Not EliminateNext Is Nothing Then
+                If Not myStep Is Nothing Then
                     Exit For
                 End If
             End If
         Next
 
-        Return EliminateNext
+        Return myStep
 
     End Function
 
     Private Function ExamineUncoloredCells(ByVal myRCB As SudokuCellList) As SudokuStep
-        Dim EliminateNext As SudokuStep = Nothing
+        Dim myStep As SudokuStep = Nothing
 
         ' look at examined RCB.  If there is only one color present
         ' but we need the other color, then there must be a link to one or
@@ -480,13 +480,13 @@ Public Class MethodColoring
             For Each myCell As SudokuCell In myUncolored
                 ' Only the first cell that sees both colours is used.
                 If isBlankCellinConflict(myCell) Then
-                    EliminateNext = FoundCellConflict(myCell)
+                    myStep = FoundCellConflict(myCell)
                     Exit For
                 End If
             Next
         End If
 
-        Return EliminateNext
+        Return myStep
     End Function
 
 
@@ -516,9 +516,9 @@ Public Class MethodColoring
     ''' cell depend on amGenerating.
     ''' </summary>
     Private Function FoundCellConflict(ByVal myCell As SudokuCell) As SudokuStep
-        Dim ICellValue As Char = CStr(iValue + 1)
+        Dim cCellValue As Char = CStr(iValue + 1)
         FoundCellConflict = New SudokuStep
-        myCell.PossibleValues = myCell.PossibleValues.Remove(ICellValue)
+        myCell.PossibleValues = myCell.PossibleValues.Remove(cCellValue)
         If amGenerating = False Then         ' to prevent method progressing while Sudoku Control is automatically building the sudoku
             With FoundCellConflict
                 .Heading = Name & " (type 2)"
@@ -529,7 +529,7 @@ Public Class MethodColoring
                 Dim myAffectedCell As New SudokuAffectedCell
                 ' The previous possible values are rebuilt by adding the value back, since the
                 ' cell was already changed above.
-                myAffectedCell.PreviousPV = myCell.PossibleValues.Add(ICellValue)     ' restores previous pv to inculde ln
+                myAffectedCell.PreviousPV = myCell.PossibleValues.Add(cCellValue)     ' restores previous pv to inculde ln
                 myAffectedCell.NewPV = myCell.PossibleValues
                 myAffectedCell.Cell = myCell
                 .AffectedCells.Add(myAffectedCell)
